@@ -926,7 +926,7 @@ Module IMPORT
             tmpStr = Mid(window, x, 1)
 
             If (Right$(tmpStr, 1) >= "0" And Right$(tmpStr, 1) <= "9") Or (Right$(tmpStr, 1) >= "A" And Right$(tmpStr, 1) <= "Z") Or (Right$(tmpStr, 1) >= "a" And Right$(tmpStr, 1) <= "z") Then
-                name = name + Chr$(AscW(tmpStr))
+                name = name + Chr(AscW(tmpStr))
             Else
                 name = name + "_"
             End If
