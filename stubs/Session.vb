@@ -270,7 +270,7 @@ Public Module Text
     ''' <summary>Keeps a value on one line and free of the "|" field separator.</summary>
     Public Function Esc(ByVal s As String) As String
         If s Is Nothing Then Return ""
-        Return s.Replace("\", "\\").Replace("|", "\p").Replace(vbCr, "\r").Replace(vbLf, "\n")
+        Return s.Replace("\", "\\").Replace("|", "\p").Replace(vbCr, "\r").Replace(vbLf, "\n").Replace(vbTab, "\t")
     End Function
 
     Public Function Unesc(ByVal s As String) As String
@@ -293,6 +293,7 @@ Public Module Text
             Case "p"c : Return "|"
             Case "r"c : Return vbCr
             Case "n"c : Return vbLf
+            Case "t"c : Return vbTab
             Case Else : Return c
         End Select
     End Function

@@ -614,6 +614,10 @@ Friend Module mExportPrefs
             sw.WriteLine("Undershoot," & PrefDimUndershoot)
             sw.WriteLine("Overshoot," & PrefDimOvershoot)
             sw.WriteLine("Use International Thousands Separator," & PrefDimThousands)
+            If CInt(sActiveVersion) > 8 Then
+                sw.WriteLine("Dim Arc Length Charstyle," & PrefDimArcLenCstyle)
+                sw.WriteLine("Dim Arc Length Linestyle," & PrefDimArcLenLstyle)
+            End If
 
             sw.Flush()
             sw.Close()
@@ -936,7 +940,7 @@ Friend Module mExportPrefs
             sw.Close()
 
             Echo("Window Status Preferences saved")
-            swLog.WriteLine("View Control Preferences saved")
+            swLog.WriteLine("Window Status Preferences saved")
             swLog.Flush()
             swLog.Close()
 
