@@ -4,7 +4,7 @@
 Public Class CF
     Private Shared ReadOnly openHandles As New Dictionary(Of Integer, Object)
     Private Shared lastHandle As Integer
-    Private Shared found As New List(Of Integer)
+    Private Shared matches As New List(Of Integer)
 
     Private Shared Function Project(ByVal path As String) As Document
         Dim s = Session.Current
@@ -28,25 +28,25 @@ Public Class CF
     End Sub
 
     Public Shared Sub Shutdown()
-        found.Clear()
+        matches.Clear()
     End Sub
 
     ''' <summary>The first project layer whose name fits the pattern and, if one is given, that holds an attribute fitting attribute (and value).</summary>
     Public Shared Function FindFirstPrjLayer(ByVal projectFile As String, ByVal name As String, ByVal attribute As String, ByVal value As String) As Integer
-        found = Project(projectFile).ProjectLayers().Where(Function(l) l.Name Like If(name, "*") AndAlso
+        matches = Project(projectFile).ProjectLayers().Where(Function(l) l.Name Like If(name, "*") AndAlso
             (String.IsNullOrEmpty(attribute) OrElse l.Attrs.Any(Function(a) a.Key Like attribute AndAlso (String.IsNullOrEmpty(value) OrElse a.Value Like value)))).Select(Function(l) l.Link).ToList()
         Return FindNextPrjLayer()
     End Function
 
     Public Shared Function FindNextPrjLayer() As Integer
-        If found.Count = 0 Then Return 0
-        Dim link = found(0)
-        found.RemoveAt(0)
+        If matches.Count = 0 Then Return 0
+        Dim link = matches(0)
+        matches.RemoveAt(0)
         Return link
     End Function
 
     Public Shared Function DBOpen(ByVal projectFile As String) As Integer
-        If Not File.Exists(projectFile) Then Return -1
+        If Not Found(projectFile) Then Return -1
         Return Open(Project(projectFile))
     End Function
 

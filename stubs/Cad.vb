@@ -754,7 +754,7 @@ Public Class Cad
     End Sub
 
     Public Shared Sub LoadStyleTable(ByVal file As String)
-        If String.IsNullOrEmpty(file) OrElse Not IO.File.Exists(file) Then Throw Fail("LoadStyleTable", "Cannot open style table " & file)
+        If String.IsNullOrEmpty(file) OrElse Not Found(file) Then Throw Fail("LoadStyleTable", "Cannot open style table " & file)
         S.StyleTable = file
     End Sub
 
@@ -815,7 +815,7 @@ Public Class Cad
 
     Public Shared Sub OpenWnd(ByVal path As String, ByVal [readOnly] As Boolean)
         S.OpenDocument()
-        If Not File.Exists(path) Then Throw Fail("OpenWnd", "Cannot open window " & path)
+        If Not Found(path) Then Throw Fail("OpenWnd", "Cannot open window " & path)
         Dim opened = Wnd.Parse(File.ReadAllText(path))
         opened.FilePath = path : opened.Name = path
         S.Windows.Add(opened)
@@ -1169,7 +1169,7 @@ Public Class Cad
     ''' <summary>Reads a file that ExportView wrote into a layer; replace empties the layer first.</summary>
     Public Shared Sub OpenBifInLayer(ByVal file As String, ByVal link As Integer, ByVal replace As Boolean)
         Dim lay = S.OpenDocument().FindLayer(link)
-        If Not IO.File.Exists(file) Then Throw Fail("OpenBifInLayer", "Cannot open " & file)
+        If Not Found(file) Then Throw Fail("OpenBifInLayer", "Cannot open " & file)
         If replace Then lay.Objects.Clear()
         Dim o As Obj = Nothing
         For Each line In IO.File.ReadAllLines(file)
@@ -1187,7 +1187,7 @@ Public Class Cad
 
     ''' <summary>Records in the current window a photo of a source window (.WND file or named view).</summary>
     Public Shared Sub CreatePhotoLV(ByVal quality As Quality, ByVal rotRef As Vector, ByVal rotVec As Vector, ByVal rotAngle As Double, ByVal xAxis As Double, ByVal source As DblExtent, ByVal window As String, ByVal dest As DblExtent)
-        If If(S.OpenDocument().IsProject, Not File.Exists(window), Not S.Doc.Views.ContainsKey(window)) Then Throw Fail("CreatePhotoLV", "No window " & window)
+        If If(S.OpenDocument().IsProject, Not Found(window), Not S.Doc.Views.ContainsKey(window)) Then Throw Fail("CreatePhotoLV", "No window " & window)
         W().Photos.Add(Join({Esc(window), Fmt(source.x1), Fmt(source.y1), Fmt(source.x2), Fmt(source.y2), Fmt(dest.x1), Fmt(dest.y1), Fmt(dest.x2), Fmt(dest.y2), Fmt(xAxis), Fmt(rotAngle)}, "|"))
     End Sub
 

@@ -114,7 +114,7 @@ Public Class Document
 
     Public Shared Function Load(ByVal path As String, ByVal isProject As Boolean) As Document
         Dim d As New Document With {.Path = path, .IsProject = isProject}
-        If Not File.Exists(path) Then
+        If Not Found(path) Then
             If isProject Then Throw New ApiException("DBOpen", AppErrorType.Application, 0, "Cannot open project " & path)
             Return d
         End If
@@ -236,7 +236,7 @@ Public Class Session
 
     Private Shared Function ReadLines(ByVal folder As String, ByVal name As String) As String()
         Dim p = IO.Path.Combine(folder, name)
-        Return If(File.Exists(p), File.ReadAllLines(p), New String() {})
+        Return If(Found(p), File.ReadAllLines(p), New String() {})
     End Function
 
     Public Function ActiveWindow() As Wnd
@@ -296,6 +296,16 @@ Public Module Text
             Case "t"c : Return vbTab
             Case Else : Return c
         End Select
+    End Function
+
+    ''' <summary>True when the file opens; unlike File.Exists, this follows MONO_IOMAP's case matching.</summary>
+    Public Function Found(ByVal path As String) As Boolean
+        Try
+            File.OpenRead(path).Dispose()
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
     End Function
 
     Public Function Num(ByVal s As String) As Double

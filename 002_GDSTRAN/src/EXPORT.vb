@@ -96,7 +96,7 @@ Sub BuildWndListWorker(ByRef Window_Alias As String)
 		single_filename = Dir
 		
 	Loop 
-	If expandable = 1 Then
+	If expandable <> 0 Then
 		Maxwndcount = 0
 		' Dir keeps one shared enumeration, so a recursive call would restart it; subfolder names
 		' are gathered first and visited only after this listing ends.
@@ -251,9 +251,10 @@ Sub export_windows()
         Dim lindex As Integer
 
         Dim phaseOffset As Integer
-        ' A .wdf holds the extent line, then per phase: 1-based number, layer name with its
-        ' attribute or project file, status E/H/B, visibility I/V, line style, character style,
-        ' pen, hue, entry count, then EXCLUDE and INCLUDE lines.
+        ' A .wdf holds the window name, the extent line, then per phase: 1-based number, layer
+        ' name with its attribute or project file, status E/H/B, visibility I/V, character style,
+        ' line style, pen, hue, entry count, then EXCLUDE and INCLUDE lines, as read_wdf reads it.
+        PrintLine(fileNumber, window_list(i_windowListIndex).window_name)
         PrintLine(fileNumber, window_list(i_windowListIndex).extent.x1, window_list(i_windowListIndex).extent.y1, window_list(i_windowListIndex).extent.x2, window_list(i_windowListIndex).extent.y2)
         For phaseIndex = 0 To (window_list(i_windowListIndex).phases.count - 1)
 
@@ -281,13 +282,13 @@ Sub export_windows()
                 PrintLine(fileNumber, "V")
             End If
 
-            If StrComp(phase_list(phaseOffset).forced_linestyle, "") <> 0 Then
-                PrintLine(fileNumber, phase_list(phaseOffset).forced_linestyle)
+            If StrComp(phase_list(phaseOffset).forced_charstyle, "") <> 0 Then
+                PrintLine(fileNumber, phase_list(phaseOffset).forced_charstyle)
             Else
                 PrintLine(fileNumber, "<none>")
             End If
-            If StrComp(phase_list(phaseOffset).forced_charstyle, "") <> 0 Then
-                PrintLine(fileNumber, phase_list(phaseOffset).forced_charstyle)
+            If StrComp(phase_list(phaseOffset).forced_linestyle, "") <> 0 Then
+                PrintLine(fileNumber, phase_list(phaseOffset).forced_linestyle)
             Else
                 PrintLine(fileNumber, "<none>")
             End If
@@ -453,11 +454,11 @@ Dim window_entry As String
                     'save phase hue
                     phase_hue = Cad.GetCurPhaseColour
                     ' A hue equal to the phase number mod 30 is stored as -1, e.g. phase 31 with
-                    ' hue 1; other hues are kept as they are.
+                    ' hue 1; other hues are stored one lower, as build_windows adds one.
                     If phase_hue = num Mod 30 Then
                         phase_list(phase_list_count).modhue = -1
                     Else
-                        phase_list(phase_list_count).modhue = phase_hue
+                        phase_list(phase_list_count).modhue = phase_hue - 1
                     End If
 
                     phase_list(phase_list_count).inclusions.offset = inclusion_list_count
@@ -472,10 +473,10 @@ Dim window_entry As String
                         RestOfLine_Renamed = Mid(RestOfLine_Renamed, InLinePos + 2)
                         InLinePos = InStr(RestOfLine_Renamed, Chr(13) + Chr(10))
                         ' Entries starting with "NOT" are exclusions and keep the text after those
-                        ' three characters, so "NOT *X" is stored as " *X" with its space.
+                        ' three characters less the spaces after them, so "NOT *X" is stored as "*X".
                         If StrComp(Left(window_entry, 3), "NOT") = 0 Then
                             ReDim Preserve exclusion_list(exclusion_list_count + 1)
-                            exclusion_list(exclusion_list_count).wildcard = Mid(window_entry, 4)
+                            exclusion_list(exclusion_list_count).wildcard = LTrim(Mid(window_entry, 4))
                             exclusion_list_count = exclusion_list_count + 1
                         Else
                             ReDim Preserve inclusion_list(inclusion_list_count + 1)
@@ -491,10 +492,6 @@ Dim window_entry As String
 
                 Cad.WindowArrange(Informatix.MGDS.Arrange.MinimiseAll)
                 Cad.CloseWindow(Informatix.MGDS.Save.Unconditional)
-
-                If status = 0 Then
-                    conversation_error()
-                End If
 
                 window_list(window_list_count).phases.count = phase_list_count - window_list(window_list_count).phases.offset
                 window_list_count = window_list_count + 1
@@ -635,11 +632,11 @@ Sub select_transfer_dir()
 	' An empty name falls through to cancel_transfer, as does an error raised while the dialog is
 	' shown.
 	If td_file <> "" Then
-		' td_file keeps the name part and td_path the folder with its trailing "\".
-		td_file = Mid(td_file, InStrRev(td_file, "\") + 1)
+		' td_file keeps the name part and td_path the folder with its trailing separator.
+		td_file = Mid(td_file, InStrRev(td_file, IO.Path.DirectorySeparatorChar) + 1)
 		td_path = StatusForm.DefInstance.SelectTDF.FileName
 		If td_path <> "" Then
-			td_path = Mid(td_path, 1, InStrRev(td_path, "\"))
+			td_path = Mid(td_path, 1, InStrRev(td_path, IO.Path.DirectorySeparatorChar))
 			' The log takes the name up to the first ".", e.g. "job.tdf" gives "job.log" and
 			' "a.b.tdf" gives "a.log".
 			FileOpen(CInt(logfile), td_path & Left(td_file, InStr(td_file, ".") - 1) & ".log", OpenMode.Output)

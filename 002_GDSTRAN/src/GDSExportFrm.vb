@@ -49,9 +49,10 @@ Friend Class GDSExportFrm
 	End Sub
 	
 	Private Sub ExportOKBtn_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ExportOKBtn.Click
-		' This hides the default instance, which is not Me when the form was created directly with
-		' New.
-		GDSExportFrm.DefInstance.Hide()
+		' This closes the default instance, which is not Me when the form was created directly with
+		' New. Closing a modal form hides it without disposing it, so its selections stay readable,
+		' and under Mono (unlike Hide) it enables the other windows again.
+		GDSExportFrm.DefInstance.Close()
 	End Sub
 	
 	Private Sub WindowExportList_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles WindowExportList.SelectedIndexChanged

@@ -56,13 +56,13 @@ Friend Class NoBIFFORM
 
     Private Sub IgnoreAllBtn_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles IgnoreAllBtn.Click
 
-        ' Ignore only hides; this flag is what skips later missing drawings.
+        ' Ignore only closes the dialog; this flag is what skips later missing drawings.
         ignore_missing_drawings = True
-        NoBIFFORM.DefInstance.Hide()
+        NoBIFFORM.DefInstance.Close()
 
     End Sub
 	
 	Private Sub IgnoreBtn_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles IgnoreBtn.Click
-		NoBIFFORM.DefInstance.Hide()
+		NoBIFFORM.DefInstance.Close()
 	End Sub
 End Class

@@ -1,0 +1,109 @@
+Imports System.Windows.Forms
+Imports GDSTRAN
+
+''' <summary>
+''' Answers the programs' dialogs in order, as a user would, from a timer on the window thread.
+''' Answers: menu:ITEM (a StatusForm menu item, once no dialog is open), file:PATH (a file
+''' dialog), click:TEXT (a button of the open dialog or message box), alias:NAME,
+''' export:[ascii];LAYERS;WINDOWS (names split by ","), replace:Replace|Merge|Cancel[,No].
+''' </summary>
+Public Module Dialogs
+    Private ReadOnly answers As New Queue(Of String)
+    Private WithEvents timer As Timer
+    Private lastForm As Form
+
+    Public Sub Expect(ByVal ParamArray list() As String)
+        For Each a In list
+            answers.Enqueue(a)
+        Next
+        If timer Is Nothing Then
+            timer = New Timer With {.Interval = 150}
+            timer.Start()
+        End If
+    End Sub
+
+    Public Function Pending() As Integer
+        Return answers.Count
+    End Function
+
+    ''' <summary>Runs the transfer program from its start: Tests.exe answer... An exception that
+    ''' escapes the program ends the run with code 3.</summary>
+    Public Sub Main(ByVal args() As String)
+        Expect(args)
+        StatusForm.Main()
+    End Sub
+
+    Private Function Buttons(ByVal c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Buttons(x)))
+    End Function
+
+    Private Sub Click(ByVal f As Form, ByVal text As String)
+        Dim b = Buttons(f).OfType(Of Button)().First(Function(x) x.Visible AndAlso x.Text.Replace("&", "") = text)
+        Later(f, AddressOf b.PerformClick)
+    End Sub
+
+    Private Sub Later(ByVal f As Form, ByVal action As MethodInvoker)
+        f.BeginInvoke(New MethodInvoker(Sub()
+                                            Try
+                                                action()
+                                            Catch ex As Exception
+                                                Console.WriteLine("Unhandled: " & ex.ToString())
+                                                Environment.Exit(3)
+                                            End Try
+                                        End Sub))
+    End Sub
+
+    Private Sub Tick() Handles timer.Tick
+        If answers.Count = 0 Then Return
+        Dim shown = Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible).ToList()
+        Dim a = answers.Peek()
+        If Environment.GetEnvironmentVariable("DIALOGS_DEBUG") <> "" Then Console.Error.WriteLine(a & " <- " & String.Join(",", shown.Select(Function(x) x.GetType().Name & ":" & x.Text & ":" & x.Enabled & ":" & x.Modal)))
+        Dim kind = a.Split(":"c)(0)
+        Dim value = a.Substring(kind.Length + If(a.Contains(":"), 1, 0))
+        Dim f As Form = Nothing
+        Select Case kind
+            Case "menu" : If shown.Count = 1 Then f = shown.OfType(Of StatusForm)().FirstOrDefault()
+            Case "file" : f = shown.FirstOrDefault(Function(x) x.GetType().Name = "DialogForm")
+            Case "alias" : f = shown.OfType(Of AliasForm)().FirstOrDefault()
+            Case "export" : f = shown.OfType(Of GDSExportFrm)().FirstOrDefault()
+            Case "replace" : f = shown.OfType(Of ReplaceForm)().FirstOrDefault()
+            Case "click" : f = shown.LastOrDefault(Function(x) Not TypeOf x Is StatusForm)
+        End Select
+        If f Is Nothing OrElse f Is lastForm Then
+            If lastForm IsNot Nothing AndAlso Not lastForm.Visible Then lastForm = Nothing
+            Return
+        End If
+        answers.Dequeue()
+        lastForm = f
+        Select Case kind
+            Case "menu"
+                Dim item = StatusForm.DefInstance.mnu_file.MenuItems.Cast(Of MenuItem)().Concat(StatusForm.DefInstance.mnu_debug.MenuItems.Cast(Of MenuItem)()).First(Function(m) m.Text.Replace("&", "") = value)
+                lastForm = Nothing
+                Later(f, AddressOf item.PerformClick)
+            Case "file"
+                Buttons(f).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = value
+                Click(f, "Open")
+            Case "alias"
+                CType(f, AliasForm).alias_list.Text = value
+                Click(f, "OK")
+            Case "export"
+                Dim parts = value.Split(";"c)
+                Dim form = CType(f, GDSExportFrm)
+                form.AsciiExportChk.Checked = parts(0) = "ascii"
+                SelectItems(form.LayerExportList, parts(1))
+                SelectItems(form.WindowExportList, parts(2))
+                Click(f, "OK")
+            Case "replace"
+                If value.EndsWith(",No") Then CType(f, ReplaceForm).AskNoBtn.Checked = True
+                Click(f, value.Split(","c)(0))
+            Case "click"
+                Click(f, value)
+        End Select
+    End Sub
+
+    Private Sub SelectItems(ByVal list As ListBox, ByVal names As String)
+        For Each n In names.Split({","c}, StringSplitOptions.RemoveEmptyEntries)
+            list.SetSelected(list.Items.IndexOf(n), True)
+        Next
+    End Sub
+End Module
