@@ -69,12 +69,10 @@ Public Module Dialogs
             Case "replace" : f = shown.OfType(Of ReplaceForm)().FirstOrDefault()
             Case "click" : f = shown.LastOrDefault(Function(x) Not TypeOf x Is StatusForm)
         End Select
-        If f Is Nothing OrElse f Is lastForm Then
-            If lastForm IsNot Nothing AndAlso Not lastForm.Visible Then lastForm = Nothing
-            Return
-        End If
+        If f Is Nothing OrElse f Is lastForm Then Return
         answers.Dequeue()
         lastForm = f
+        AddHandler f.VisibleChanged, AddressOf Hidden
         Select Case kind
             Case "menu"
                 Dim item = StatusForm.DefInstance.mnu_file.MenuItems.Cast(Of MenuItem)().Concat(StatusForm.DefInstance.mnu_debug.MenuItems.Cast(Of MenuItem)()).First(Function(m) m.Text.Replace("&", "") = value)
@@ -99,6 +97,12 @@ Public Module Dialogs
             Case "click"
                 Click(f, value)
         End Select
+    End Sub
+
+    ''' <summary>A form that was answered may be shown again (a dialog reused) once it has closed.</summary>
+    Private Sub Hidden(ByVal sender As Object, ByVal e As EventArgs)
+        If sender Is lastForm AndAlso Not lastForm.Visible Then lastForm = Nothing
+        RemoveHandler CType(sender, Form).VisibleChanged, AddressOf Hidden
     End Sub
 
     Private Sub SelectItems(ByVal list As ListBox, ByVal names As String)

@@ -478,7 +478,7 @@ Module IMPORT
         AliasForm.DefInstance.alias_list.Text = ""
         aliasIter = Informatix.MGDS.CF.QAliasOpen(prj, True, "*", Informatix.MGDS.AliasName.en_Window)
 
-        If Informatix.MGDS.CF.QAliasHasCurrentRecord(0) Then
+        If Informatix.MGDS.CF.QAliasHasCurrentRecord(aliasIter) Then
             Do
                 Informatix.MGDS.CF.QAliasGetName(aliasIter, aliasName)
 
@@ -518,7 +518,7 @@ Module IMPORT
         aliasName = ""
 
         aliasIter = Informatix.MGDS.CF.QAliasOpen(prj, True, "*", Informatix.MGDS.AliasName.en_Layer)
-        If Informatix.MGDS.CF.QAliasHasCurrentRecord(0) Then
+        If Informatix.MGDS.CF.QAliasHasCurrentRecord(aliasIter) Then
             Do
                 Informatix.MGDS.CF.QAliasGetName(aliasIter, aliasName)
 
@@ -574,12 +574,12 @@ Module IMPORT
 
         If tdf_name <> "" Then
             ' Keeps only the file name. td_path below keeps the folder with its trailing
-            ' backslash, and the .wdf, .xmp and drawing files are looked up there.
-            tdf_name = Mid(tdf_name, InStrRev(tdf_name, "\") + 1)
+            ' separator, and the .wdf, .xmp and drawing files are looked up there.
+            tdf_name = Mid(tdf_name, InStrRev(tdf_name, IO.Path.DirectorySeparatorChar) + 1)
             td_path = StatusForm.DefInstance.SelectTDF.FileName
 
             If td_path <> "" Then 'User wants to process transfer definition file
-                td_path = Mid(td_path, 1, InStrRev(td_path, "\"))
+                td_path = Mid(td_path, 1, InStrRev(td_path, IO.Path.DirectorySeparatorChar))
                 ' The log is named from the file name up to its first dot: "job.tdf" gives
                 ' "job.log", and so does "job.v2.tdf".
                 FileOpen(logfile, td_path & Left(tdf_name, InStr(tdf_name, ".") - 1) & ".log", OpenMode.Output)
@@ -932,7 +932,7 @@ Module IMPORT
             End If
         Next x
 
-        pl_name = UCase(td_path & name & ".WDF")
+        pl_name = td_path & UCase(name & ".WDF")
 
         debug_msg(1, "Processing wdf file " & pl_name)
 
@@ -1120,7 +1120,7 @@ WdfParseError:
         Dim sfactor As Double
         Dim ln As String
 
-        fileName = UCase(td_path & xmp_name & ".xmp")
+        fileName = td_path & UCase(xmp_name & ".xmp")
 
         debug_msg(1, "Processing xmp file " & fileName)
 
@@ -1330,7 +1330,7 @@ XMPParseError:
                         ' integer style is created with range 1 to 5000.
                         Try
                             ' should work if variable already generated.
-                            Call Informatix.MGDS.Cad.GetXMLAttrstyle(xmlName, attDef)
+                            Call Informatix.MGDS.Cad.GetXMLAttrstyle(xmlName, "R" & attDef)
                         Catch ae As Informatix.MGDS.ApiException
                             ' generate variable and add to current Project.
                             Dim varText As String
@@ -1362,7 +1362,7 @@ XMPParseError:
 
                         Try
                             ' should work if variable already generated.
-                            Call Informatix.MGDS.Cad.GetXMLAttrstyle(xmlName, attDef)
+                            Call Informatix.MGDS.Cad.GetXMLAttrstyle(xmlName, "R" & attDef)
                         Catch ae As Informatix.MGDS.ApiException
                             ' generate variable and add to current Project.
                             Call Informatix.MGDS.Cad.Echo(ae.Message)
@@ -1412,7 +1412,7 @@ XMPParseError:
                                 txtNum = txtNum + 1
                                 currDescName = attDef & ("-pt") & CStr(txtNum)
                                 Try
-                                    Call Informatix.MGDS.Cad.GetXMLAttrstyle(xmlName, currDescName)
+                                    Call Informatix.MGDS.Cad.GetXMLAttrstyle(xmlName, "R" & currDescName)
                                 Catch ae As Informatix.MGDS.ApiException
                                     ' generate variable and add to current Project.
                                     Call Informatix.MGDS.Cad.Echo(ae.Message)
@@ -1483,7 +1483,7 @@ XMPParseError:
 
         ' Makes the assembly layer current before ObjectGet.
         Call Informatix.MGDS.Cad.CurLayLink(assemblyLink)
-        Call Informatix.MGDS.Cad.ObjectGet(memberLink(memberID).llink, memberID, False)
+        Call Informatix.MGDS.Cad.ObjectGet(memberLink(memberID).llink, memberLink(memberID).vlink, False)
     End Sub
 
 
@@ -1520,7 +1520,7 @@ XMPParseError:
         td_path = StatusForm.DefInstance.SelectTDF.FileName
 
         If LCase(Mid(td_path, InStrRev(td_path, ".") + 1)) = "bif" Then
-            td_filename = Mid(td_path, InStrRev(td_path, "\") + 1)
+            td_filename = Mid(td_path, InStrRev(td_path, IO.Path.DirectorySeparatorChar) + 1)
             debug_msg(1, "Selected BIF file " & td_path)
         End If
 
