@@ -297,6 +297,7 @@ Module GDSTRAN1
                         ' With no document open, a MAN file is created to receive the imported
                         ' data.
                         MGDS.Cad.CreateMANFile()
+                        mgds_sys = MGDS.Sys.MG_MAN
                         MGDS.Cad.GetSetData(project_file)
                         MGDS.Cad.WindowArrange(MGDS.Arrange.MG_vertical_horizontal)
                     End If

@@ -173,7 +173,7 @@ Module IMPORT
                 If xmp_window_list(xw).source_window_name <> "" Then
 
                     ' If no window matches, src_name and src_ext keep whatever they held before.
-                    find_source_window(xmp_window_list(xw).source_window_name, src_name, src_ext.x1, src_ext.y1, src_ext.x2, src_ext.y2)
+                    find_source_window(xmp_window_list(xw).source_window_name, src_name, src_ext.x1, src_ext.y1, src_ext.x2, src_ext.y2, xw)
 
                     rot_xax = atan2(xmp_window_list(xw).source_rotation(1), xmp_window_list(xw).source_rotation(0))
 
@@ -185,7 +185,7 @@ Module IMPORT
                         windowPath = src_name
                     End If
                 Else
-                    find_source_window(xmp_window_list(xw).window_name, src_name, src_ext.x1, src_ext.y1, src_ext.x2, src_ext.y2)
+                    find_source_window(xmp_window_list(xw).window_name, src_name, src_ext.x1, src_ext.y1, src_ext.x2, src_ext.y2, xw)
 
                     If mgds_sys = Informatix.MGDS.Sys.s_WorkStationOS Then
                         windowPath = w_alias_dir & src_name & ".WND"
@@ -359,6 +359,7 @@ Module IMPORT
             If mgds_sys = Informatix.MGDS.Sys.s_Windows Then
                 conv.Start(mgds_sessionId(0), 30000)
 
+                For x = 0 To drawing_list_count - 1
                 If Informatix.MGDS.Cad.LayerScanStart("*", layerName, layerIndex) Then
                     Do
                         ' The scan ends at the first layer whose name matches, whether or not its
@@ -390,6 +391,7 @@ Module IMPORT
                         End If
                     Loop While Informatix.MGDS.Cad.LayerNext(layerName, layerIndex)
                 End If
+                Next
             Else
                 Call Informatix.MGDS.CF.Initialise()
 
@@ -429,26 +431,26 @@ Module IMPORT
 
     ' Searches the newly created window list (winow_list) for the window with the name 'window'. Returns the fixed name and
     ' source extents.
-    Public Sub find_source_window(ByRef window As String, ByRef fixed_name As String, ByRef xl As Double, ByRef yl As Double, ByRef xh As Double, ByRef yh As Double)
+    Public Sub find_source_window(ByRef window As String, ByRef fixed_name As String, ByRef xl As Double, ByRef yl As Double, ByRef xh As Double, ByRef yh As Double, ByVal xw As Integer)
         ' Matches on the unfiltered window name. There is no early exit, so the last match wins;
         ' with no match every ByRef output keeps its previous value.
         Dim x As Integer
 
-        For x = 0 To xmp_window_list_count - 1
+        For x = 0 To window_list_count - 1
             If window_list(x).window_name = window Then
                 fixed_name = window_list(x).fixed_name
-                ' Entries that name a source window use the source extent read from the multiplot
-                ' file instead of the window's own extent.
-                If xmp_window_list(x).source_window_name = "" Then
+                ' When multiplot entry xw names a source window, the source extent read from the
+                ' multiplot file is used instead of the window's own extent.
+                If xmp_window_list(xw).source_window_name = "" Then
                     xl = window_list(x).extent.x1
                     yl = window_list(x).extent.y1
                     xh = window_list(x).extent.x2
                     yh = window_list(x).extent.y2
                 Else
-                    xl = xmp_window_list(x).source_extent.x1
-                    yl = xmp_window_list(x).source_extent.y1
-                    xh = xmp_window_list(x).source_extent.x2
-                    yh = xmp_window_list(x).source_extent.y2
+                    xl = xmp_window_list(xw).source_extent.x1
+                    yl = xmp_window_list(xw).source_extent.y1
+                    xh = xmp_window_list(xw).source_extent.x2
+                    yh = xmp_window_list(xw).source_extent.y2
                 End If
             End If
         Next
