@@ -1114,10 +1114,10 @@ Public Class Cad
         End If
     End Sub
 
-    Private Shared Function Scan(ByVal layers As IEnumerable(Of Layer), ByVal pattern As String) As Boolean
+    Private Shared Function Scan(ByVal layers As IEnumerable(Of Layer), ByVal pattern As String, ByVal type As String) As Boolean
         S.ScanList = New List(Of Obj) : S.ScanLayers = New List(Of Layer)
         For Each lay In layers
-            For Each o In lay.Objects.Where(Function(x) x.Name Like pattern)
+            For Each o In lay.Objects.Where(Function(x) x.Name Like pattern AndAlso x.Type Like type)
                 S.ScanList.Add(o) : S.ScanLayers.Add(lay)
             Next
         Next
@@ -1125,13 +1125,15 @@ Public Class Cad
         Return ObjectNext()
     End Function
 
-    ''' <summary>Scans the objects of the layers that the current window shows with this status ("E": editable).</summary>
-    Public Shared Function ObjectScan(ByVal status As String) As Boolean
-        Return Scan(W().Phases.Where(Function(p) status <> "E" OrElse p.Status = PhStat.Editable).Select(Function(p) S.Doc.FindLayer(p.Link)).ToList(), "*")
+    ''' <summary>Scans the objects of the layers that the current window shows; "E" takes only their
+    ''' entities (plain objects), not the objects that place assemblies.</summary>
+    Public Shared Function ObjectScan(ByVal kinds As String) As Boolean
+        Dim layers = W().Phases.Select(Function(p) S.Doc.FindLayer(p.Link)).ToList()
+        Return Scan(layers, "*", If(kinds = "E", "Plain", "*"))
     End Function
 
     Public Shared Function ObjectScanLayer(ByVal link As Integer, ByVal type As String, ByVal pattern As String, ByVal mode As ScanMode, ByVal low As Vector, ByVal high As Vector) As Boolean
-        Return Scan({S.OpenDocument().FindLayer(link)}, pattern)
+        Return Scan({S.OpenDocument().FindLayer(link)}, pattern, "*")
     End Function
 
     Public Shared Function ObjectNext() As Boolean

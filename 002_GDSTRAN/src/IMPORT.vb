@@ -90,8 +90,10 @@ Module IMPORT
             If tmpStr = "" Then
                 debug_msg(0, "No .bif/.aif file found for " & drawing_name)
                 missing_drawing_name = drawing_name
+                pathname = ""
 
-                ' A missing file only warns; the drawing is still added to the list.
+                ' A missing file only warns; the drawing is still added to the list, with no file,
+                ' so import_drawings creates its layer empty.
                 If ignore_missing_drawings = False Then
                     NoBIFFORM.DefInstance.ShowDialog()
                 End If
@@ -752,11 +754,12 @@ Module IMPORT
 
             ' Read the associated CIF file created by GDS 4.81 bifout.
             ' The CIF file has the same name as the .bif file.
-            cifName = Mid(drawing_list(x).pathname, 1, Len(drawing_list(x).pathname) - 3) & "cif"
-
             ' Replaces the last three characters of the path, so "plan.bif" and "plan.aif" both
-            ' give "plan.cif".
-            read_CIF(cifName, lay_link)
+            ' give "plan.cif"; a drawing with no file has none.
+            If drawing_list(x).pathname <> "" Then
+                cifName = Mid(drawing_list(x).pathname, 1, Len(drawing_list(x).pathname) - 3) & "cif"
+                read_CIF(cifName, lay_link)
+            End If
 
             If mgds_sys = Informatix.MGDS.Sys.s_WorkStationOS Then
                 Call Informatix.MGDS.Cad.DisownLayer(lay_link, Informatix.MGDS.Save.sav_Nos)
