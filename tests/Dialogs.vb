@@ -62,7 +62,8 @@ Public Module Dialogs
         Dim value = a.Substring(kind.Length + If(a.Contains(":"), 1, 0))
         Dim f As Form = Nothing
         Select Case kind
-            Case "menu" : If shown.Count = 1 Then f = shown.OfType(Of StatusForm)().FirstOrDefault()
+            Case "menu" ' once the window has loaded (its Load checks Level 1) and no dialog is open
+                If shown.Count = 1 AndAlso (StatusForm.DefInstance.mnu_debug_1.Checked Or StatusForm.DefInstance.mnu_debug_2.Checked) Then f = shown.OfType(Of StatusForm)().FirstOrDefault()
             Case "file" : f = shown.FirstOrDefault(Function(x) x.GetType().Name = "DialogForm")
             Case "alias" : f = shown.OfType(Of AliasForm)().FirstOrDefault()
             Case "export" : f = shown.OfType(Of GDSExportFrm)().FirstOrDefault()
