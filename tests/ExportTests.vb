@@ -46,6 +46,17 @@ Public Class ExportTests
     End Sub
 
     <Test>
+    Public Sub LayerNamesBecomeFileNamesOfLettersDigitsAndUnderscores()
+        Dim project = NewProject()
+        File.AppendAllLines(project, {"LAYER|4|Floor 1-A|LAYERS|Layer|0", "OBJECT|1|STAIR|Plain|1/2/0|0"})
+        Dim out = NewFolder()
+        Transfer(NewSession("project:" & project), "menu:Export to TDF", "file:" & Path.Combine(out, "job.tdf"), "alias:WINDOWS", "export:;Floor 1-A;", "click:Cancel", "click:OK", "menu:Exit")
+
+        Assert.That(Lines(out, "Floor_1_A.bif"), Has.Member("OBJECT|1|STAIR|Plain|1/2/0|0"))
+        Assert.That(Lines(out, "job.tdf"), [Is].EqualTo({"DRAWING Floor 1-A MicroGDS Export"}))
+    End Sub
+
+    <Test>
     Public Sub Level2AddsTheLevel2MessagesAndLevel1LeavesThemOut()
         Dim session = NewSession("project:" & NewProject())
         Dim out = NewFolder()

@@ -87,6 +87,27 @@ Public Class ImportTests
         Assert.That(File.Exists(Path.Combine(session, "man.txt")) AndAlso File.ReadAllText(Path.Combine(session, "man.txt")).Contains("LAYER|"), [Is].False)
     End Sub
 
+    <Test>
+    Public Sub ABifIsTakenBeforeAnAifAndABadTransferFileEndsTheTransfer()
+        Dim out = NewFolder()
+        File.WriteAllLines(Path.Combine(out, "PLAN.bif"), {"BIF|PLAN", "OBJECT|1|FROM_BIF|Plain|0/0/0|0"})
+        File.WriteAllLines(Path.Combine(out, "PLAN.aif"), {"BIF|PLAN", "OBJECT|1|FROM_AIF|Plain|0/0/0|0"})
+        File.WriteAllLines(Path.Combine(out, "job.tdf"), {"DRAWING PLAN p.fgb", "WINDOW NOWHERE"})
+        Dim session = NewSession("none")
+        Dim shown = Transfer(session, "menu:Import from TDF", "file:" & Path.Combine(out, "job.tdf"), "click:OK", "click:Cancel", "click:OK", "menu:Exit")
+        Assert.That(shown, Does.Contain("0, Unable to open file " & Path.Combine(out, "NOWHERE.WDF") & " - continuing").And.Contain("1, Transfer session completed"))
+        Assert.That(RecordsOf(Path.Combine(session, "man.txt")), Has.Member("OBJECT|1|FROM_BIF|Plain|0/0/0|0").And.No.Member("OBJECT|1|FROM_AIF|Plain|0/0/0|0"))
+
+        File.WriteAllLines(Path.Combine(out, "job.tdf"), {"DRAWING PLAN p.fgb", "LAYER PLAN"})
+        shown = Transfer(NewSession("none"), "menu:Import from TDF", "file:" & Path.Combine(out, "job.tdf"), "click:OK")
+        Assert.That(shown, Does.Contain("1, Unknown tdf record type skipped: LAYER PLAN").And.Not.Contain("Importing drawing PLAN p.fgb"))
+
+        File.WriteAllLines(Path.Combine(out, "job.tdf"), {"WINDOW W"})
+        File.WriteAllLines(Path.Combine(out, "W.WDF"), {"W", "0 10 10 0", " 1", "PLAN p.fgb", "X", "V", "<none>", "<none>", "-1", "-1", "0"})
+        shown = Transfer(NewSession("none"), "menu:Import from TDF", "file:" & Path.Combine(out, "job.tdf"), "click:OK", "click:OK")
+        Assert.That(shown, Does.Contain("0, Bad drawing status X").And.Not.Contain("Creating Window"))
+    End Sub
+
     ''' <summary>A .bif and the .cif beside it: assembly A1 of members 7 and 3, an integer and a long text.</summary>
     Private Shared Function Rooms() As String
         Dim folder = NewFolder()
