@@ -39,7 +39,7 @@ Public Class Cad
 
     Public Shared Function GetSessionIDs(ByVal ids() As Integer, ByVal count As Integer) As Integer
         If Session.FolderName() Is Nothing OrElse count < 1 Then Return 0
-        ids(0) = Session.Load().Id
+        ids(0) = Session.StoredId()
         Return 1
     End Function
 

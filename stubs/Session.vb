@@ -198,6 +198,12 @@ Public Class Session
         Return f
     End Function
 
+    ''' <summary>The running session's id, read without loading its document.</summary>
+    Public Shared Function StoredId() As Integer
+        Dim line = ReadLines(FolderName(), "session.txt").FirstOrDefault(Function(l) l.StartsWith("id="))
+        Return If(line Is Nothing, 1, CInt(line.Substring(3)))
+    End Function
+
     Public Shared Function Load() As Session
         Dim s As New Session With {.Folder = FolderName()}
         If s.Folder Is Nothing Then Throw New ApiException("Start", AppErrorType.Application, 0, "No MicroGDS session is running")
