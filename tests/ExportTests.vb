@@ -46,14 +46,17 @@ Public Class ExportTests
     End Sub
 
     <Test>
-    Public Sub LayerNamesBecomeFileNamesOfLettersDigitsAndUnderscores()
+    Public Sub LayerNamesBecomeUpperCaseFileNamesThatTheImportFinds()
         Dim project = NewProject()
-        File.AppendAllLines(project, {"LAYER|4|Floor 1-A|LAYERS|Layer|0", "OBJECT|1|STAIR|Plain|1/2/0|0"})
+        File.AppendAllLines(project, {"LAYER|4|Stairs-2a|LAYERS|Layer|0", "OBJECT|1|STAIR|Plain|1/2/0|0"})
         Dim out = NewFolder()
-        Transfer(NewSession("project:" & project), "menu:Export to TDF", "file:" & Path.Combine(out, "job.tdf"), "alias:WINDOWS", "export:;Floor 1-A;", "click:Cancel", "click:OK", "menu:Exit")
+        Transfer(NewSession("project:" & project), "menu:Export to TDF", "file:" & Path.Combine(out, "job.tdf"), "alias:WINDOWS", "export:;Stairs-2a;", "click:Cancel", "click:OK", "menu:Exit")
 
-        Assert.That(Lines(out, "Floor_1_A.bif"), Has.Member("OBJECT|1|STAIR|Plain|1/2/0|0"))
-        Assert.That(Lines(out, "job.tdf"), [Is].EqualTo({"DRAWING Floor 1-A MicroGDS Export"}))
+        Assert.That(Lines(out, "STAIRS_2A.bif"), Has.Member("OBJECT|1|STAIR|Plain|1/2/0|0"))
+        Assert.That(Lines(out, "job.tdf"), [Is].EqualTo({"DRAWING Stairs-2a MicroGDS Export"}))
+        Dim session = NewSession("none")
+        Transfer(session, "menu:Import from TDF", "file:" & Path.Combine(out, "job.tdf"), "click:Cancel", "click:OK", "menu:Exit")
+        Assert.That(Lines(session, "man.txt"), Has.Member("LAYER|1|Stairs-2a||Layer|0").And.Member("OBJECT|1|STAIR|Plain|1/2/0|0"))
     End Sub
 
     <Test>

@@ -36,10 +36,10 @@ Function add_layer(ByRef layer_name As String, ByRef layer_number As Integer, By
 	filename = ""
 	For i = 1 To Len(layer_name)
 		v = Asc(Mid(layer_name, i, 1))
-		' Keeps only ASCII letters and digits and turns every other character into "_", e.g.
-		' "Floor 1-A" gives "Floor_1_A".
+		' Keeps only ASCII letters and digits, upper-cased as filter_name does for the import's
+		' look-up, and turns every other character into "_", e.g. "Floor 1-A" gives "FLOOR_1_A".
 		If (((v >= 48) And (v <= 57)) Or ((v >= 65) And (v <= 90)) Or ((v >= 97) And (v <= 122))) Then
-			filename = filename & Chr(v)
+			filename = filename & UCase(Chr(v))
 		Else
 			filename = filename & "_"
 		End If
