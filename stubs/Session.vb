@@ -285,7 +285,7 @@ Public Module Text
         While i < s.Length
             If s(i) = "\"c AndAlso i + 1 < s.Length Then
                 i += 1
-                b.Append(Select_(s(i)))
+                b.Append(Unescaped(s(i)))
             Else
                 b.Append(s(i))
             End If
@@ -294,7 +294,7 @@ Public Module Text
         Return b.ToString()
     End Function
 
-    Private Function Select_(ByVal c As Char) As String
+    Private Function Unescaped(ByVal c As Char) As String
         Select Case c
             Case "p"c : Return "|"
             Case "r"c : Return vbCr
