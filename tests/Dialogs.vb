@@ -22,10 +22,6 @@ Public Module Dialogs
         End If
     End Sub
 
-    Public Function Pending() As Integer
-        Return answers.Count
-    End Function
-
     ''' <summary>Runs the transfer program from its start: Tests.exe answer... An exception that
     ''' escapes the program ends the run with code 3.</summary>
     Public Sub Main(ByVal args() As String)
@@ -57,7 +53,6 @@ Public Module Dialogs
         If answers.Count = 0 Then Return
         Dim shown = Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible).ToList()
         Dim a = answers.Peek()
-        If Environment.GetEnvironmentVariable("DIALOGS_DEBUG") <> "" Then Console.Error.WriteLine(a & " <- " & String.Join(",", shown.Select(Function(x) x.GetType().Name & ":" & x.Text & ":" & x.Enabled & ":" & x.Modal)))
         Dim kind = a.Split(":"c)(0)
         Dim value = a.Substring(kind.Length + If(a.Contains(":"), 1, 0))
         Dim f As Form = Nothing
