@@ -520,6 +520,17 @@ Sub select_export_entities()
 
     debug_msg(1, "Initialising export selection dialog")
 
+    ' Clears the lists and the dialog's lists that an earlier transfer filled, so each export
+    ' starts afresh, as read_tdf does for the import.
+    window_list_count = 0
+    phase_list_count = 0
+    inclusion_list_count = 0
+    exclusion_list_count = 0
+    transfer_defn_cnt = 0
+    layer_list_count = 0
+    GDSExportFrm.DefInstance.WindowExportList.Items.Clear()
+    GDSExportFrm.DefInstance.LayerExportList.Items.Clear()
+
     'Get list of layers
     'Get list of windows
     'Get list of attributes by layer
@@ -701,6 +712,8 @@ Dim expandable_Renamed As Boolean
 
     ' Find Alias
     aid = CF.QAliasOpen(pid, True, "*", Informatix.MGDS.AliasName.All)
+
+    AliasForm.DefInstance.alias_list.Items.Clear()
 
     If CF.QAliasHasCurrentRecord(aid) = True Then
         Do

@@ -86,10 +86,11 @@ Friend Class StatusForm
         mnu_export_Click(eventSender, eventArgs)
     End Sub
     ''' <summary>
-    ''' Import and export run the same gdstran_Main; only For_Import, set first, differs.
+    ''' Import and export run the same gdstran_Main; only For_Import and openBif, set first, differ.
     ''' </summary>
     Sub mnu_export_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnu_export.Click
         For_Import = False
+        openBif = False
         gdstran_Main()
     End Sub
     Sub mnu_import_Popup(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnu_import.Popup
@@ -97,6 +98,7 @@ Friend Class StatusForm
     End Sub
     Sub mnu_import_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnu_import.Click
         For_Import = True
+        openBif = False
         gdstran_Main()
     End Sub
 
@@ -104,6 +106,7 @@ Friend Class StatusForm
     ''' openBif is set before gdstran_Main runs.
     ''' </summary>
     Private Sub MenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem1.Click
+        For_Import = False
         openBif = True
         gdstran_Main()
     End Sub
