@@ -6,6 +6,7 @@ Imports GDSTRAN
 ''' Answers: menu:ITEM (a StatusForm menu item, once no dialog is open), file:PATH (a file
 ''' dialog), click:TEXT (a button of the open dialog or message box), alias:NAME,
 ''' export:[ascii];LAYERS;WINDOWS (names split by ","), replace:Replace|Merge|Cancel[,No].
+''' It prints what it answers: a file dialog's title, the alias list, the export lists.
 ''' </summary>
 Public Module Dialogs
     Private ReadOnly answers As New Queue(Of String)
@@ -75,14 +76,17 @@ Public Module Dialogs
                 lastForm = Nothing
                 Later(f, AddressOf item.PerformClick)
             Case "file"
+                Console.WriteLine("File dialog: " & f.Text)
                 Buttons(f).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = value
                 Click(f, "Open")
             Case "alias"
+                Console.WriteLine("Aliases: " & Listed(CType(f, AliasForm).alias_list.Items, {}))
                 CType(f, AliasForm).alias_list.Text = value
                 Click(f, "OK")
             Case "export"
                 Dim parts = value.Split(";"c)
                 Dim form = CType(f, GDSExportFrm)
+                Console.WriteLine("Layers: " & Listed(form.LayerExportList.Items, form.LayerExportList.SelectedItems) & " Windows: " & Listed(form.WindowExportList.Items, form.WindowExportList.SelectedItems))
                 form.AsciiExportChk.Checked = parts(0) = "ascii"
                 SelectItems(form.LayerExportList, parts(1))
                 SelectItems(form.WindowExportList, parts(2))
@@ -100,6 +104,11 @@ Public Module Dialogs
         If sender Is lastForm AndAlso Not lastForm.Visible Then lastForm = Nothing
         RemoveHandler CType(sender, Form).VisibleChanged, AddressOf Hidden
     End Sub
+
+    ''' <summary>A list's items as the tests read them, e.g. "A,*B" where B is selected.</summary>
+    Private Function Listed(ByVal items As IEnumerable, ByVal selected As IEnumerable) As String
+        Return String.Join(",", items.Cast(Of Object)().Select(Function(x) If(selected.Cast(Of Object)().Contains(x), "*", "") & x.ToString()))
+    End Function
 
     Private Sub SelectItems(ByVal list As ListBox, ByVal names As String)
         For Each n In names.Split({","c}, StringSplitOptions.RemoveEmptyEntries)

@@ -96,4 +96,34 @@ Public Class ExportTests
         Assert.That(File.ReadAllLines(Path.Combine(folder, "session.txt")), Has.Member("document=none"))
         Assert.That(shown, Does.Contain("1, You have not selected a MicroGDS project."))
     End Sub
+
+    ''' <summary>
+    ''' One run of the window: Export, Export, Import from TDF, Import from BIF, Export. Each shows its own
+    ''' file dialog and fresh dialog lists, and each export writes only what it chose.
+    ''' </summary>
+    <Test>
+    Public Sub EachTransferOfOneRunDoesItsOwnJobWithOnlyItsOwnChoices()
+        Dim a = NewFolder(), b = NewFolder(), c = NewFolder()
+        Dim shown = Transfer(NewSession("project:" & NewProject()),
+            "menu:Export to TDF", "file:" & Path.Combine(a, "job.tdf"), "alias:WINDOWS", "export:;;PLAN1", "click:Cancel", "click:OK",
+            "menu:Export to TDF", "file:" & Path.Combine(b, "job.tdf"), "alias:WINDOWS", "export:;;PLAN1,sub\DET", "click:Cancel", "click:OK",
+            "menu:Import from TDF", "file:" & Path.Combine(a, "job.tdf"), "alias:WINDOWS", "alias:LAYERS", "replace:Replace,No", "click:Cancel", "click:OK",
+            "menu:Import from BIF", "file:" & Path.Combine(a, "SITE.bif"), "alias:WINDOWS", "alias:LAYERS", "replace:Replace", "click:OK",
+            "menu:Export to TDF", "file:" & Path.Combine(c, "job.tdf"), "alias:WINDOWS", "export:;;sub\DET", "click:Cancel", "click:OK", "menu:Exit")
+
+        Dim shownLines = shown.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(l) l.TrimEnd()).ToList()
+        Assert.That(shownLines.Where(Function(l) l.StartsWith("File dialog: ")), [Is].EqualTo({"File dialog: Create Transfer Definition File",
+            "File dialog: Create Transfer Definition File", "File dialog: Select Transfer Definition File", "File dialog: Select BIF file", "File dialog: Create Transfer Definition File"}))
+        Assert.That(shownLines.Where(Function(l) l.StartsWith("Aliases: ")), [Is].EqualTo({"Aliases: LAYERS,WINDOWS", "Aliases: LAYERS,WINDOWS",
+            "Aliases: WINDOWS", "Aliases: LAYERS", "Aliases: WINDOWS", "Aliases: LAYERS", "Aliases: LAYERS,WINDOWS"}))
+        Dim lists = shownLines.Where(Function(l) l.StartsWith("Layers: ")).ToList()
+        Assert.That(lists.Count, [Is].EqualTo(3))
+        For Each l In lists
+            Assert.That(l, Does.StartWith("Layers: PLAN,ELEV,SITE Windows: "))
+            Assert.That(l.Substring(l.IndexOf("Windows: ") + 9).Split(","c), [Is].EquivalentTo({"PLAN1", "sub\DET", "VIEW3D"}))
+        Next
+        Assert.That(Lines(b, "job.tdf"), [Is].EqualTo({"DRAWING PLAN plan.fgb", "DRAWING ELEV elev.fgb", "DRAWING SITE MicroGDS Export", "WINDOW PLAN1", "WINDOW DET"}))
+        Assert.That(Lines(c, "job.tdf"), [Is].EqualTo({"DRAWING PLAN plan.fgb", "DRAWING ELEV elev.fgb", "WINDOW DET"}))
+        Assert.That(Directory.GetFiles(c).Select(Function(f) Path.GetFileName(f)), [Is].EquivalentTo({"job.tdf", "job.log", "DET.wdf", "PLAN.bif", "ELEV.bif"}))
+    End Sub
 End Class
