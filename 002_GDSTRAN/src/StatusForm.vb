@@ -103,7 +103,7 @@ Friend Class StatusForm
     End Sub
 
     ''' <summary>
-    ''' openBif is set before gdstran_Main runs.
+    ''' For_Import and openBif are set before gdstran_Main runs.
     ''' </summary>
     Private Sub MenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem1.Click
         For_Import = False
