@@ -110,4 +110,17 @@ Public Class PrefsTests
         Assert.That(log.Last(), [Is].EqualTo("Preferences exported from MicroGDS Pro 10.0"))
         Assert.That(Lines(folder, "p.txt"), [Is].EqualTo({"[MicroGDS Pro 10.0]"}))
     End Sub
+
+    <Test>
+    Public Sub ASectionThatFailsLeavesThePrefsFileFreeForTheNext()
+        Dim folder = NewFolder()
+        PrefsFile = Path.Combine(folder, "p.txt")
+        logFile = Path.Combine(folder, "p.log")
+        Environment.SetEnvironmentVariable("MGDS_SESSION", Path.Combine(folder, "none"))
+        SaveWindowStatus()
+
+        Environment.SetEnvironmentVariable("MGDS_SESSION", NewSession("none", Own))
+        SaveWindowStatus()
+        Assert.That(Lines(folder, "p.txt"), [Is].EqualTo({"", "[Window Status]", "Query,1", "Dialog,1", "Toolbars,0", "View Parameters,1", "Navigator,1", "Organiser,0", "Mini Window Editor,1"}))
+    End Sub
 End Class

@@ -553,6 +553,7 @@ Friend Module mExportPrefs
             swLog.WriteLine(e.ApiFunction & " - " & e.Message)
             swLog.Flush()
             swLog.Close()
+            If sw IsNot Nothing Then sw.Close()
 
         Finally
 
@@ -718,19 +719,22 @@ Friend Module mExportPrefs
             conv.Start()
 
             ' A NoCurDialogue error from this call is met by calling CreateMANFile and retrying
-            ' once. Any other API error from this call is caught here and dropped, and the
-            ' remaining nudge reads still run.
+            ' once. Any other API error from this call goes on to the outer Catch, which logs it,
+            ' and no [Nudge Values] section is written.
             Try
                 GetPrefNudgeMoveBy(PrefNudgeBy1, PrefNudgeBy2)
             Catch e As Informatix.MGDS.ApiException
                 If e.ErrorOccurred(0, Informatix.MGDS.AppError.NoCurDialogue) Then
                     CreateMANFile()
-                    ' fail records that CreateMANFile was called. CloseFile then runs only after
-                    ' every nudge value has been read, and only in that case.
+                    ' fail records that CreateMANFile was called. CloseFile then runs only in that
+                    ' case: after every nudge value has been read, or in the outer Catch when a
+                    ' read fails.
                     fail = True
                     ' A second failure of this call is not handled by the inner Catch. It goes to
                     ' the outer one, and no [Nudge Values] section is written.
                     GetPrefNudgeMoveBy(PrefNudgeBy1, PrefNudgeBy2)
+                Else
+                    Throw
                 End If
             End Try
             PrefNudgeMode = GetPrefNudgeMoveMode
@@ -738,8 +742,8 @@ Friend Module mExportPrefs
             GetPrefNudgeMovePercent(PrefNudgePercent1, PrefNudgePercent2)
             GetPrefNudgeZoom(PrefNudgeZoom1, PrefNudgeZoom2)
             If fail Then
-                CloseFile(Informatix.MGDS.Save.SaveAndProtect)
                 fail = False
+                CloseFile(Informatix.MGDS.Save.SaveAndProtect)
             End If
 
             sw = File.AppendText(PrefsFile)
@@ -765,6 +769,7 @@ Friend Module mExportPrefs
             swLog.WriteLine(e.ApiFunction & " - " & e.Message)
             swLog.Flush()
             swLog.Close()
+            If fail Then CloseFile(Informatix.MGDS.Save.SaveAndProtect)
         Finally
             conv.Stop()
         End Try
@@ -870,6 +875,7 @@ Friend Module mExportPrefs
             swLog.WriteLine(e.ApiFunction & " - " & e.Message)
             swLog.Flush()
             swLog.Close()
+            If sw IsNot Nothing Then sw.Close()
         Finally
             conv.Stop()
         End Try
@@ -948,6 +954,7 @@ Friend Module mExportPrefs
             swLog.WriteLine(e.ApiFunction & " - " & e.Message)
             swLog.Flush()
             swLog.Close()
+            sw.Close()
         Finally
             conv.Stop()
         End Try
