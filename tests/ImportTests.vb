@@ -2,7 +2,8 @@
 <TestFixture>
 Public Class ImportTests
     Private Const Multiplot As String = "Window: PLAN1|Corner1: 0 0|Corner2: 100 50|Scale: 1|Axis: 1 0| |" &
-        "Window: PLAN1|Corner1: 100 0|Corner2: 200 50|Scale: 2|Axis: 0 1|Source: DET|Corner1: -5 -5|Corner2: 5 5|Axis: 0 1| "
+        "Window: PLAN1|Corner1: 100 0|Corner2: 200 50|Scale: 2|Axis: 0 1|Source: DET|Corner1: -5 -5|Corner2: 5 5|Axis: 0 1| |" &
+        "Window: DET|Corner1: 200 0|Corner2: 300 50|Scale: 1|Axis: 1 0| "
 
     ''' <summary>What a project or MAN file holds, one record a line.</summary>
     Private Shared Function RecordsOf(ByVal file As String) As String()
@@ -42,7 +43,8 @@ Public Class ImportTests
         Assert.That(Phases(File.ReadAllText(Path.Combine(wnd, "DET.WND")), layers), [Is].EqualTo(Phases(File.ReadAllText(Path.Combine(original, "sub", "DET.WND")), RecordsOf(source))))
         Dim sheet = Lines(wnd, "SHEET.WND")
         Assert.That(sheet, Has.Member("PHOTO|" & Informatix.MGDS.Text.Esc(wnd & "\PLAN1.WND") & "|0|0|200|100|0|0|100|50|0|0"))
-        Assert.That(sheet, Has.Member("PHOTO|" & Informatix.MGDS.Text.Esc(wnd & "\DET.WND") & "|-5|-5|5|5|100|0|200|50|" & Informatix.MGDS.Text.Fmt(GDSTRAN.GDSTRAN1.pi / 2) & "|0"))
+        Assert.That(sheet, Has.Member("PHOTO|" & Informatix.MGDS.Text.Esc(wnd & "\DET.WND") & "|-5|-5|5|5|100|0|200|50|" & Informatix.MGDS.Text.Fmt(-GDSTRAN.GDSTRAN1.pi / 2) & "|0"))
+        Assert.That(sheet, Has.Member("PHOTO|" & Informatix.MGDS.Text.Esc(wnd & "\DET.WND") & "|-10|-20|30|40|200|0|300|50|0|0"))
         Assert.That(shown, Does.Contain("1, Creating Photo Window SHEET"))
     End Sub
 

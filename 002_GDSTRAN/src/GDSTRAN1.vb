@@ -106,18 +106,18 @@ Module GDSTRAN1
 
     ''' <summary>
     ''' Returns the negated four-quadrant angle of (s, c) in radians: s=1, c=1 gives -pi/4; s=1,
-    ''' c=-1 gives -3pi/4; s=0, c=-1 gives -pi.
+    ''' c=-1 gives -3pi/4; s=0, c=-1 gives -pi; s=1, c=0 gives -pi/2.
     ''' </summary>
     Function atan2(ByRef s As Double, ByRef c As Double) As Double
         Dim theta As Double
-        ' When c is within 1e-10 of zero the result is not negated: +pi/2 for positive s, -pi/2
+        ' When c is within 1e-10 of zero the result is negated too: -pi/2 for positive s, +pi/2
         ' for zero or negative s.
         If (Math.Abs(c) < 0.0000000001) Then
             ' Avoid Div by zero
             If (s > 0) Then
-                atan2 = pi / 2
-            Else
                 atan2 = -pi / 2
+            Else
+                atan2 = pi / 2
             End If
         Else
             theta = Math.Atan(Math.Abs(s / c))

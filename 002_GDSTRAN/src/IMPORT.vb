@@ -340,6 +340,8 @@ Module IMPORT
                     ' Error 1122: Name already exists in View
                     If ae.ErrorOccurred(Informatix.MGDS.AppErrorType.ae_App, Informatix.MGDS.AppError.MGDS_NAME_IN_USE) Then
                         Call Informatix.MGDS.Cad.CloseWindow(Informatix.MGDS.Save.sav_Yes)
+                    Else
+                        Throw
                     End If
                 End Try
             End If
@@ -1263,8 +1265,8 @@ XMPParseError:
         Dim memberStr As String
         Dim tempDesc As String
 
+        Dim cifFile As System.IO.StreamReader
         Try
-            Dim cifFile As System.IO.StreamReader
             cifFile = System.IO.File.OpenText(sInFile)
             Dim Count As Integer
             Count = 0
@@ -1446,10 +1448,11 @@ XMPParseError:
 
 
             Loop
-            cifFile.Close()
 
         Catch ex As IO.FileNotFoundException
             debug_msg(1, "No associated CIF file - continuing")
+        Finally
+            If cifFile IsNot Nothing Then cifFile.Close()
         End Try
 
     End Sub
