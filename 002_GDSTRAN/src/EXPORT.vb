@@ -159,16 +159,14 @@ Sub export_data()
     End Try
 
 	
-	Dim logfile_f(0) As Integer
-	logfile_f(0) = logfile
-	FileClose(logfile_f)
+	FileClose(logfile)
 	transfer_end()
 	
 End Sub
 
 Sub export_layers()
 	
-	Dim b_layerListIndex As Integer
+	Dim layerListIndex As Integer
 	Dim x1 As Double
 	Dim y1 As Double
 	Dim x2 As Double
@@ -194,26 +192,26 @@ Sub export_layers()
         Informatix.MGDS.Cad.SetUnits("mm", 2)
         Informatix.MGDS.Cad.SetAxesScale(1)
 
-        For b_layerListIndex = 0 To layer_list_count - 1
+        For layerListIndex = 0 To layer_list_count - 1
 
-            If layer_list(b_layerListIndex).forExport = True Then
+            If layer_list(layerListIndex).forExport = True Then
 
-                debug_msg(2, "Exporting layer " + layer_list(b_layerListIndex).layer_name)
+                debug_msg(2, "Exporting layer " + layer_list(layerListIndex).layer_name)
 
                 ' Each marked layer is loaded, exported and deleted in turn, so every export file
                 ' holds a single layer.
-                Informatix.MGDS.Cad.CreateLinkedLayer(layer_list(b_layerListIndex).layer_number, 1)
+                Informatix.MGDS.Cad.CreateLinkedLayer(layer_list(layerListIndex).layer_number, 1)
                 Informatix.MGDS.Cad.ZoomExtents()
                 Informatix.MGDS.Cad.GetZoomArea(x2, x1, y2, y1)
 
-                Informatix.MGDS.Cad.ExportView(td_path + layer_list(b_layerListIndex).f_name + fileExt, "")
+                Informatix.MGDS.Cad.ExportView(td_path + layer_list(layerListIndex).f_name + fileExt, "")
 
                 'Delete layer
-                Informatix.MGDS.Cad.DeleteLayer(layer_list(b_layerListIndex).layer_number, Informatix.MGDS.Save.Always)
+                Informatix.MGDS.Cad.DeleteLayer(layer_list(layerListIndex).layer_number, Informatix.MGDS.Save.Always)
 
             End If
 
-        Next b_layerListIndex
+        Next layerListIndex
 		
 		'Delete tmp window
         debug_msg(1, "Deleting temporary window")
@@ -352,8 +350,7 @@ End Sub
 Sub scan_window(ByRef window_name As String)
 Dim window_entry As String
 	Dim window_path As String
-	Dim RestOfLine_Renamed As String
-	Dim x_Renamed As Integer
+	Dim RestOfLine As String
 	Dim InLinePos As Integer
 	Dim phase_name As String
 	Dim layer_number As Integer
@@ -463,15 +460,15 @@ Dim window_entry As String
 
                     phase_list(phase_list_count).inclusions.offset = inclusion_list_count
                     phase_list(phase_list_count).exclusions.offset = exclusion_list_count
-                    Cad.GetCurPhaseInc(RestOfLine_Renamed)
+                    Cad.GetCurPhaseInc(RestOfLine)
                     ' The appended CRLF ends the last entry too; the loop stops at the first empty
                     ' line, so an empty inclusion text adds no entries.
-                    RestOfLine_Renamed = RestOfLine_Renamed + Chr(13) + Chr(10)
-                    InLinePos = InStr(RestOfLine_Renamed, Chr(13) + Chr(10))
-                    While CBool(InLinePos > 1)
-                        window_entry = Left(RestOfLine_Renamed, InLinePos - 1)
-                        RestOfLine_Renamed = Mid(RestOfLine_Renamed, InLinePos + 2)
-                        InLinePos = InStr(RestOfLine_Renamed, Chr(13) + Chr(10))
+                    RestOfLine = RestOfLine + vbCrLf
+                    InLinePos = InStr(RestOfLine, vbCrLf)
+                    While InLinePos > 1
+                        window_entry = Left(RestOfLine, InLinePos - 1)
+                        RestOfLine = Mid(RestOfLine, InLinePos + 2)
+                        InLinePos = InStr(RestOfLine, vbCrLf)
                         ' Entries starting with "NOT" are exclusions and keep the text after those
                         ' three characters less the spaces after them, so "NOT *X" is stored as "*X".
                         If StrComp(Left(window_entry, 3), "NOT") = 0 Then
@@ -512,7 +509,6 @@ Sub select_export_entities()
     Dim l_name As String
     Dim layer_link As Integer
     Dim rvalue As String
-    Dim expandable_Renamed As Boolean
     Dim windowIndex As Integer
     Dim layerIndex As Integer
     Dim currentWindowName As String
@@ -599,12 +595,12 @@ Sub select_export_entities()
 
         GDSExportFrm.DefInstance.ShowDialog()
 
-        For windowIndex = 0 To GDSExportFrm.DefInstance.LayerExportList.SelectedItems.Count - 1
+        For layerIndex = 0 To GDSExportFrm.DefInstance.LayerExportList.SelectedItems.Count - 1
             If GDSExportFrm.DefInstance.LayerExportList.SelectedIndex > -1 Then
-                currentLayerName = GDSExportFrm.DefInstance.LayerExportList.SelectedItems(windowIndex).ToString
+                currentLayerName = GDSExportFrm.DefInstance.LayerExportList.SelectedItems(layerIndex).ToString
                 mark_layer_for_export(currentLayerName)
             End If
-        Next windowIndex
+        Next layerIndex
 
         For windowIndex = 0 To GDSExportFrm.DefInstance.WindowExportList.SelectedItems.Count - 1
             If GDSExportFrm.DefInstance.WindowExportList.SelectedIndex > -1 Then
@@ -650,7 +646,7 @@ Sub select_transfer_dir()
 			td_path = Mid(td_path, 1, InStrRev(td_path, IO.Path.DirectorySeparatorChar))
 			' The log takes the name up to the first ".", e.g. "job.tdf" gives "job.log" and
 			' "a.b.tdf" gives "a.log".
-			FileOpen(CInt(logfile), td_path & Left(td_file, InStr(td_file, ".") - 1) & ".log", OpenMode.Output)
+			FileOpen(logfile, td_path & Left(td_file, InStr(td_file, ".") - 1) & ".log", OpenMode.Output)
 			logfile_open = 1
 			debug_msg(2, "Exporting to transfer definition file " & td_path & td_file)
 			Exit Sub
@@ -680,9 +676,9 @@ Sub write_td_file()
     For layerIndex = 0 To layer_list_count - 1
         If layer_list(layerIndex).forExport = True Then
             If (StrComp(layer_list(layerIndex).att_val, "") <> 0) Then
-                PrintLine(fileNumber, "DRAWING " & CStr(layer_list(layerIndex).layer_name) & " " & layer_list(layerIndex).att_val)
+                PrintLine(fileNumber, "DRAWING " & layer_list(layerIndex).layer_name & " " & layer_list(layerIndex).att_val)
             Else
-                PrintLine(fileNumber, "DRAWING " & CStr(layer_list(layerIndex).layer_name) & " " & project_file)
+                PrintLine(fileNumber, "DRAWING " & layer_list(layerIndex).layer_name & " " & project_file)
             End If
         End If
     Next layerIndex
@@ -705,7 +701,7 @@ Sub select_export_alias(ByRef project_file As String)
 Dim pid As Integer
 Dim aid As Integer
 Dim dir_name As String
-Dim expandable_Renamed As Boolean
+Dim isExpandable As Boolean
 
     debug_msg(1, "Selected project is " + project_file)
     pid = CF.DBOpen(project_file)
@@ -718,8 +714,8 @@ Dim expandable_Renamed As Boolean
     If CF.QAliasHasCurrentRecord(aid) = True Then
         Do
             CF.QAliasGetName(aid, aliasName)
-            CF.DBAliasDeref(pid, aliasName, Informatix.MGDS.AliasName.All, expandable_Renamed, dir_name)
-            expandable = expandable_Renamed
+            CF.DBAliasDeref(pid, aliasName, Informatix.MGDS.AliasName.All, isExpandable, dir_name)
+            expandable = isExpandable
             AliasForm.DefInstance.alias_list.Items.Add(aliasName)
         Loop While CF.QAliasMoveNext(aid) = True
     End If
@@ -731,9 +727,9 @@ Dim expandable_Renamed As Boolean
 	
     ' The listing loop leaves expandable and dir_name from the last alias it visited, so the
     ' chosen alias is dereferenced again here.
-    CF.DBAliasDeref(pid, aliasName, Informatix.MGDS.AliasName.All, expandable_Renamed, dir_name)
+    CF.DBAliasDeref(pid, aliasName, Informatix.MGDS.AliasName.All, isExpandable, dir_name)
 
-    expandable = expandable_Renamed
+    expandable = isExpandable
     w_alias_name = aliasName
     CF.DBMakeAbsolute(pid, dir_name, w_alias_dir)
 
