@@ -43,7 +43,7 @@ Friend Class AliasForm
     Private Sub btn_OK_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles btn_OK.Click
         aliasName = DefInstance.alias_list.Text
         If aliasName = "" Then
-            MsgBox("No alias selected, please select an alias", 0, "Selection error")
+            MsgBox("No alias selected, please select an alias", MsgBoxStyle.OKOnly, "Selection error")
         Else
             Me.Close()
         End If

@@ -172,7 +172,7 @@ Module GDSTRAN1
             level = 1
             msg = "Loading style file " & style_filename
             debug_msg(level, msg)
-            Call MGDS.Cad.LoadStyleTable((style_filename))
+            Call MGDS.Cad.LoadStyleTable(style_filename)
         Catch ex As Exception
             level = 1
             msg = "Style file open dialog cancelled - no style file selected"
@@ -240,7 +240,7 @@ Module GDSTRAN1
         Dim gdsCnv As MGDS.Conversation
         Dim maxNameLen, minNameLen, maxHelpLen As Integer
         Dim attributeType As MGDS.AttributeType
-        Dim mnem, name, value_Renamed As String
+        Dim mnem, name, value As String
         Dim err2 As MGDS.ApiException
 
         StatusForm.DefInstance.Visible = True
@@ -313,7 +313,7 @@ Module GDSTRAN1
             ' If the L*DF mnemonic cannot be read, it is defined with these defaults. Its own
             ' Catch keeps this from being treated as a conversation error.
             Try
-                MGDS.Cad.GetMnemDefLV("L*DF", attributeType, minNameLen, maxNameLen, maxHelpLen, name, value_Renamed)
+                MGDS.Cad.GetMnemDefLV("L*DF", attributeType, minNameLen, maxNameLen, maxHelpLen, name, value)
             Catch err2
                 mnem = "L*DF"
                 attributeType = MGDS.AttributeType.MG_segment_text
@@ -321,8 +321,8 @@ Module GDSTRAN1
                 maxNameLen = 0
                 maxHelpLen = 132
                 name = "GDS Drawing/File Names"
-                value_Renamed = ""
-                MGDS.Cad.MnemDefLV(mnem, attributeType, minNameLen, maxNameLen, maxHelpLen, name, value_Renamed)
+                value = ""
+                MGDS.Cad.MnemDefLV(mnem, attributeType, minNameLen, maxNameLen, maxHelpLen, name, value)
             End Try
 
         Catch err1 As MGDS.ApiException
@@ -359,12 +359,12 @@ Module GDSTRAN1
         debug_msg(level, msg)
     End Sub
     Sub transfer_abort(ByVal errMsg As String)
-        MsgBox("Transfer session aborted" + (vbCrLf) + errMsg, 0, "GDS Transfer")
+        MsgBox("Transfer session aborted" + vbCrLf + errMsg, MsgBoxStyle.OKOnly, "GDS Transfer")
         logfile_open = 0
         End
     End Sub
     Sub transfer_end()
-        MsgBox("Transfer session completed. " + (Now()), 0, "GDS Transfer")
+        MsgBox("Transfer session completed. " + Now(), MsgBoxStyle.OKOnly, "GDS Transfer")
         ' Unlike transfer_abort, this does not end the program.
         logfile_open = 0
     End Sub
