@@ -12,7 +12,7 @@ Module IMPORT
     ''' </summary>
     Public assemblyLink As Integer
     Public objALink As Integer
-    Public m As Integer ' used to locate largest member number in CIF file
+    Public maxMemberID As Integer ' used to locate largest member number in CIF file
     ''' <summary>
     ''' Indexed by the object's R*BIFReferenceID value, not by position, so slots for IDs that never
     ''' occur hold empty links.
@@ -159,11 +159,11 @@ Module IMPORT
 
                 rot_ref.x = 0
                 rot_ref.y = 0
-                rot_ref.x = 0
+                rot_ref.z = 0
 
                 rot_vec.x = 0
                 rot_vec.y = 0
-                rot_vec.x = 0
+                rot_vec.z = 0
 
                 rot_angle = 0
                 ' Derived from the axis pair that read_xmp stored; replaced below by the source
@@ -469,7 +469,7 @@ Module IMPORT
         ' Called only on the workstation OS. The project database opened here is closed before the
         ' layer alias dialog.
         Dim aliasIter, prj As Integer
-        Dim dummy As String
+        Dim dir_name As String
 
         debug_msg(1, "Selected project is " & project_file)
 
@@ -489,7 +489,7 @@ Module IMPORT
                 Informatix.MGDS.CF.QAliasGetName(aliasIter, aliasName)
 
                 ' no need to localise since projects are always English
-                Informatix.MGDS.CF.DBAliasDeref(prj, aliasName, Informatix.MGDS.AliasName.en_Window, Nothing, dummy)
+                Informatix.MGDS.CF.DBAliasDeref(prj, aliasName, Informatix.MGDS.AliasName.en_Window, Nothing, dir_name)
                 AliasForm.DefInstance.alias_list.Items.Add(aliasName)
             Loop While Informatix.MGDS.CF.QAliasMoveNext(aliasIter)
         End If
@@ -506,8 +506,8 @@ Module IMPORT
         w_alias_name = aliasName
 
         ' no need to localise since projects are always English
-        Informatix.MGDS.CF.DBAliasDeref(prj, w_alias_name, Informatix.MGDS.AliasName.en_Window, Nothing, dummy)
-        Informatix.MGDS.CF.DBMakeAbsolute(prj, dummy, w_alias_dir)
+        Informatix.MGDS.CF.DBAliasDeref(prj, w_alias_name, Informatix.MGDS.AliasName.en_Window, Nothing, dir_name)
+        Informatix.MGDS.CF.DBMakeAbsolute(prj, dir_name, w_alias_dir)
         ' The trailing separator lets callers append a file name directly, as build_windows does
         ' with the name and ".WND".
         w_alias_dir = w_alias_dir & "\"
@@ -529,7 +529,7 @@ Module IMPORT
                 Informatix.MGDS.CF.QAliasGetName(aliasIter, aliasName)
 
                 ' no need to localise since projects are always English
-                Informatix.MGDS.CF.DBAliasDeref(prj, aliasName, Informatix.MGDS.AliasName.en_Layer, Nothing, dummy)
+                Informatix.MGDS.CF.DBAliasDeref(prj, aliasName, Informatix.MGDS.AliasName.en_Layer, Nothing, dir_name)
 
                 AliasForm.DefInstance.alias_list.Items.Add(aliasName)
             Loop While Informatix.MGDS.CF.QAliasMoveNext(aliasIter)
@@ -814,7 +814,7 @@ Module IMPORT
                     read_xmp(transfer_defns(x).entity_name)
                 Case Else
                     debug_msg(1, "Bad transfer entity_type " & Str(transfer_defns(x).entity_type))
-                    MsgBox("Internal error - bad transfer entity type", 48, "GDS transfer")
+                    MsgBox("Internal error - bad transfer entity type", MsgBoxStyle.Exclamation, "GDS transfer")
                     transfer_abort("Internal error - bad transfer entity type")
             End Select
         Next
@@ -1029,7 +1029,7 @@ Module IMPORT
                 phase_list(phase_list_count).drawing_status = Informatix.MGDS.PhStat.phstat_OnLayBk
             Else
                 debug_msg(0, "Bad drawing status " & ld_stat)
-                MsgBox("Bad drawing status " & ld_stat, 48, "GDS Transfer")
+                MsgBox("Bad drawing status " & ld_stat, MsgBoxStyle.Exclamation, "GDS Transfer")
                 transfer_abort("Bad drawing status " & ld_stat)
             End If
 
@@ -1039,7 +1039,7 @@ Module IMPORT
                 phase_list(phase_list_count).phase_visibility = True
             Else
                 debug_msg(0, "Bad phase visibility " & pl_ph_state)
-                MsgBox("Bad phase visibility " & pl_ph_state, 48, "GDS Transfer")
+                MsgBox("Bad phase visibility " & pl_ph_state, MsgBoxStyle.Exclamation, "GDS Transfer")
                 transfer_abort("Bad phase visibility " & pl_ph_state)
             End If
 
@@ -1104,12 +1104,12 @@ Module IMPORT
 
 WdfNotOpenable:
         debug_msg(0, "Unable to open file " & pl_name & " - continuing")
-        MsgBox("Unable to open file " & pl_name & " - continuing", 48, "GDS Transfer")
+        MsgBox("Unable to open file " & pl_name & " - continuing", MsgBoxStyle.Exclamation, "GDS Transfer")
         Exit Sub
 
 WdfParseError:
         debug_msg(0, "Error parsing file " & pl_name & " - exiting")
-        MsgBox("Error parsing file " & pl_name & " - exiting", 48, "GDS Transfer")
+        MsgBox("Error parsing file " & pl_name & " - exiting", MsgBoxStyle.Exclamation, "GDS Transfer")
         transfer_abort("Error parsing file " & pl_name & " - exiting")
     End Sub
 
@@ -1120,10 +1120,10 @@ WdfParseError:
     ''' </summary>
     Public Sub read_xmp(ByRef xmp_name As String)
         Dim fileName As String
-        Dim tempX As String
+        Dim wndName As String
         Dim num As Integer
         Dim x1, y1, x2, y2 As Double
-        Dim [or] As Double, oy As Double
+        Dim ox As Double, oy As Double
         Dim sfactor As Double
         Dim ln As String
 
@@ -1147,7 +1147,7 @@ WdfParseError:
         ' the axis vector as two numbers, then a separator line.
         Do Until EOF(num)
             ln = LineInput(num)
-            tempX = Trim(Mid(ln, InStr(ln, ":") + 1))
+            wndName = Trim(Mid(ln, InStr(ln, ":") + 1))
 
             ln = LineInput(num)
             ln = Trim(Mid(ln, InStr(ln, ":") + 1))
@@ -1165,7 +1165,7 @@ WdfParseError:
 
             ln = LineInput(num)
             ln = Trim(Mid(ln, InStr(ln, ":") + 1))
-            [or] = CDbl(Trim(Left(ln, InStr(ln, " "))))
+            ox = CDbl(Trim(Left(ln, InStr(ln, " "))))
             oy = CDbl(Trim(Mid(ln, InStr(ln, " "))))
 
 
@@ -1174,11 +1174,11 @@ WdfParseError:
             ReDim xmp_window_list(xmp_window_list_count).rotation(2)
             ReDim xmp_window_list(xmp_window_list_count).source_rotation(2)
 
-            xmp_window_list(xmp_window_list_count).window_name = tempX
+            xmp_window_list(xmp_window_list_count).window_name = wndName
             ' The first corner read comes first in the extent.
             xmp_window_list(xmp_window_list_count).extent = New Informatix.MGDS.Cad.DblExtent(x2, y2, x1, y1)
             xmp_window_list(xmp_window_list_count).scalef = sfactor
-            xmp_window_list(xmp_window_list_count).rotation(0) = [or]
+            xmp_window_list(xmp_window_list_count).rotation(0) = ox
             xmp_window_list(xmp_window_list_count).rotation(1) = oy
 
             ln = LineInput(num)
@@ -1187,7 +1187,7 @@ WdfParseError:
             ' source-window block of name, two corners and axis vector, followed by its own
             ' separator line.
             If ln <> " " Then
-                tempX = Trim(Mid(ln, InStr(ln, ":") + 1))
+                wndName = Trim(Mid(ln, InStr(ln, ":") + 1))
 
                 ln = LineInput(num)
                 ln = Trim(Mid(ln, InStr(ln, ":") + 1))
@@ -1201,14 +1201,14 @@ WdfParseError:
 
                 ln = LineInput(num)
                 ln = Trim(Mid(ln, InStr(ln, ":") + 1))
-                [or] = CDbl(Trim(Left(ln, InStr(ln, " "))))
+                ox = CDbl(Trim(Left(ln, InStr(ln, " "))))
                 oy = CDbl(Trim(Mid(ln, InStr(ln, " "))))
 
 
                 ReDim Preserve xmp_window_list(xmp_window_list_count + 1)
-                xmp_window_list(xmp_window_list_count).source_window_name = tempX
+                xmp_window_list(xmp_window_list_count).source_window_name = wndName
                 xmp_window_list(xmp_window_list_count).source_extent = New Informatix.MGDS.Cad.DblExtent(x2, y2, x1, y1)
-                xmp_window_list(xmp_window_list_count).source_rotation(0) = [or]
+                xmp_window_list(xmp_window_list_count).source_rotation(0) = ox
                 xmp_window_list(xmp_window_list_count).source_rotation(1) = oy
 
                 ln = LineInput(num)
@@ -1229,14 +1229,14 @@ WdfParseError:
 XMPNotOpenable:
         debug_msg(0, "Unable to open file " & fileName & " - continuing")
 
-        MsgBox("Unable to open file " & fileName & " - continuing", 48 + 0, "GDS Transfer")
+        MsgBox("Unable to open file " & fileName & " - continuing", MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "GDS Transfer")
 
         Exit Sub
 
 XMPParseError:
         debug_msg(0, "Error parsing file " & fileName & " - exiting")
 
-        MsgBox("Error parsing file " & fileName & " - exiting", 48 + 0, "GDS Transfer")
+        MsgBox("Error parsing file " & fileName & " - exiting", MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "GDS Transfer")
 
         transfer_abort("Error parsing file " & fileName & " - exiting")
     End Sub
@@ -1252,13 +1252,12 @@ XMPParseError:
         Dim objLine As String
         Dim attLine As String
         Dim attDef As String
-        Dim discard As String
+        Dim textLine As String
         Dim pos As Integer
         Dim ID As String
         Dim xmlName As String
-        Dim enumArray() As Integer
         Dim currDescName As String
-        Dim oLavel As String
+        Dim layType As String
         Dim oType As String
         Dim txtNum As Integer
         Dim tempStr As String
@@ -1273,8 +1272,8 @@ XMPParseError:
             debug_msg(1, "Creating Assemblies from " & sInFile)
             ' Reset for each file so FindMember re-indexes the objects of this layer.
             cifScan = False
-            m = 0 ' initialise
-            ReDim memberLink(m)
+            maxMemberID = 0 ' initialise
+            ReDim memberLink(maxMemberID)
             Do While cifFile.Peek() >= 0
                 objLine = cifFile.ReadLine()
                 If (InStr(objLine, "410") = 1) Then ' ##########  Create new Assembly ###################
@@ -1291,17 +1290,14 @@ XMPParseError:
                     objLine = cifFile.ReadLine()
 
                 ElseIf (InStr(objLine, "#MEMBER") = 4) Or (InStr(objLine, "#REP") = 4) Then ' ###################  attach member to Assembly #####################
-                    ' begin by finding next available array element.
                     Count = Count + 1
                     ' The member number follows the first space after the #MEMBER or #REP tag,
                     ' which must start in column 4.
-                    ReDim enumArray(Count)
                     pos = InStr(objLine, "#")
                     pos = InStr(pos + 1, objLine, " ")
                     memberStr = LTrim(Mid(objLine, pos))
-                    enumArray(Count) = CInt(memberStr)
 
-                    FindMember((enumArray(Count)), Count)
+                    FindMember(CInt(memberStr), Count)
 
                 Else
 
@@ -1309,9 +1305,9 @@ XMPParseError:
                     ' assembly's hook, then clears the flag so this happens once per assembly.
                     If assemblyOrigin = True Then
                         ' When creating an Assembly origin is always 0,0.
-                        Call Informatix.MGDS.Cad.GetCurLayType(oLavel)
+                        Call Informatix.MGDS.Cad.GetCurLayType(layType)
                         Call Informatix.MGDS.Cad.GetCurObjType(oType)
-                        If (oLavel = "Assembly" And oType = "Plain") Then
+                        If (layType = "Assembly" And oType = "Plain") Then
                             Call Informatix.MGDS.Cad.CurLayLink(Informatix.MGDS.Cad.GetLayerOfParent(Informatix.MGDS.Cad.LayerLinkFromPath(tempStr), objALink))
                             Call Informatix.MGDS.Cad.CurObject(Informatix.MGDS.Cad.GetLayerOfParent(Informatix.MGDS.Cad.LayerLinkFromPath(tempStr), objALink), objALink)
                             Call Informatix.MGDS.Cad.ResetObject()
@@ -1346,16 +1342,16 @@ XMPParseError:
                             Call Informatix.MGDS.Cad.SetXMLAttrstyle(xmlName)
                         End Try
                         ' MemberID at start of next Line
-                        Call Informatix.MGDS.Cad.GetCurLayType(oLavel)
+                        Call Informatix.MGDS.Cad.GetCurLayType(layType)
                         Call Informatix.MGDS.Cad.GetCurObjType(oType)
-                        If (oLavel = "Assembly" And oType = "Plain") Then
+                        If (layType = "Assembly" And oType = "Plain") Then
                             Call Informatix.MGDS.Cad.CurLayLink(Informatix.MGDS.Cad.GetLayerOfParent(assemblyLink, objALink))
                             Call Informatix.MGDS.Cad.CurObject(Informatix.MGDS.Cad.GetLayerOfParent(assemblyLink, objALink), objALink)
                             Call Informatix.MGDS.Cad.ResetObject()
                         End If
                         ' The value is the next line, trimmed on the left.
                         attLine = LTrim(cifFile.ReadLine())
-                        Call Informatix.MGDS.Cad.AttVal(("R") & attDef, attLine)
+                        Call Informatix.MGDS.Cad.AttVal("R" & attDef, attLine)
 
                     ElseIf (InStr(1, objLine, "212") = 1) Then ' Found Annnotation/Text being attached to the current object.
 
@@ -1379,9 +1375,9 @@ XMPParseError:
                             Call Informatix.MGDS.Cad.SetXMLAttrstyle(xmlName)
                         End Try
 
-                        Call Informatix.MGDS.Cad.GetCurLayType(oLavel)
+                        Call Informatix.MGDS.Cad.GetCurLayType(layType)
                         Call Informatix.MGDS.Cad.GetCurObjType(oType)
-                        If (oLavel = "Assembly" And oType = "Plain") Then
+                        If (layType = "Assembly" And oType = "Plain") Then
                             Call Informatix.MGDS.Cad.CurLayLink(Informatix.MGDS.Cad.GetLayerOfParent(Informatix.MGDS.Cad.LayerLinkFromPath(tempStr), objALink))
                             Call Informatix.MGDS.Cad.CurObject(Informatix.MGDS.Cad.GetLayerOfParent(Informatix.MGDS.Cad.LayerLinkFromPath(tempStr), objALink), objALink)
                             Call Informatix.MGDS.Cad.ResetObject()
@@ -1410,14 +1406,14 @@ XMPParseError:
                             ' the value is just this line.
                             Call Informatix.MGDS.Cad.GetAttVal("R" & currDescName, tempDesc)
                             ' append to previous line.
-                            discard = Trim(cifFile.ReadLine())
-                            tempDesc = tempDesc & vbCrLf & discard
+                            textLine = Trim(cifFile.ReadLine())
+                            tempDesc = tempDesc & vbCrLf & textLine
                             ' Is the text 800 characters or longer?
                             If (Len(tempDesc) >= 800) Then
                                 ' Yes - so create new description.
                                 ' assign line to a new description.
                                 txtNum = txtNum + 1
-                                currDescName = attDef & ("-pt") & CStr(txtNum)
+                                currDescName = attDef & "-pt" & txtNum
                                 Try
                                     Call Informatix.MGDS.Cad.GetXMLAttrstyle(xmlName, "R" & currDescName)
                                 Catch ae As Informatix.MGDS.ApiException
@@ -1428,7 +1424,7 @@ XMPParseError:
                                     xmlName = varText & "<TextMnemonic Name='R" & currDescName & "' Prompt='Imported from CIF file' MaxLines='65535'/>"
                                     Call Informatix.MGDS.Cad.SetXMLAttrstyle(xmlName)
                                 End Try
-                                tempDesc = discard
+                                tempDesc = textLine
                             End If
                         Catch err As Exception
                             tempDesc = Trim(cifFile.ReadLine())
@@ -1469,9 +1465,9 @@ XMPParseError:
                     Dim s As String
                     Call Informatix.MGDS.Cad.GetAttVal("R*BIFReferenceID", s)
                     If s <> "" Then
-                        If CInt(s) > m Then
+                        If CInt(s) > maxMemberID Then
                             ReDim Preserve memberLink(CInt(s))
-                            m = CInt(s)
+                            maxMemberID = CInt(s)
                         End If
                         memberLink(CInt(s)).llink = Informatix.MGDS.Cad.GetCurLayLink()
                         memberLink(CInt(s)).vlink = Informatix.MGDS.Cad.GetCurObjLink()
