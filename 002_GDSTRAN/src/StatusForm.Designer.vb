@@ -52,7 +52,7 @@ Partial Class StatusForm
         Me.StatusBox = New System.Windows.Forms.TextBox()
         Me.MainMenu1 = New System.Windows.Forms.MainMenu()
         Me.mnu_file = New System.Windows.Forms.MenuItem()
-        Me.MenuItem1 = New System.Windows.Forms.MenuItem()
+        Me.mnu_import_bif = New System.Windows.Forms.MenuItem()
         Me.mnu_import = New System.Windows.Forms.MenuItem()
         Me.mnu_export = New System.Windows.Forms.MenuItem()
         Me.mnu_exit = New System.Windows.Forms.MenuItem()
@@ -103,13 +103,13 @@ Partial Class StatusForm
         'mnu_file
         '
         Me.mnu_file.Index = 0
-        Me.mnu_file.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuItem1, Me.mnu_import, Me.mnu_export, Me.mnu_exit})
+        Me.mnu_file.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.mnu_import_bif, Me.mnu_import, Me.mnu_export, Me.mnu_exit})
         Me.mnu_file.Text = "&File"
         '
-        'MenuItem1
+        'mnu_import_bif
         '
-        Me.MenuItem1.Index = 0
-        Me.MenuItem1.Text = "&Import from BIF"
+        Me.mnu_import_bif.Index = 0
+        Me.mnu_import_bif.Text = "&Import from BIF"
         '
         'mnu_import
         '
@@ -166,6 +166,6 @@ Partial Class StatusForm
 
     End Sub
     Friend WithEvents SelectTDF As System.Windows.Forms.OpenFileDialog
-    Friend WithEvents MenuItem1 As System.Windows.Forms.MenuItem
+    Friend WithEvents mnu_import_bif As System.Windows.Forms.MenuItem
 #End Region 
 End Class

@@ -105,7 +105,7 @@ Friend Class StatusForm
     ''' <summary>
     ''' For_Import and openBif are set before gdstran_Main runs.
     ''' </summary>
-    Private Sub MenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem1.Click
+    Private Sub mnu_import_bif_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnu_import_bif.Click
         For_Import = False
         openBif = True
         gdstran_Main()
