@@ -132,7 +132,7 @@ Friend Module mExportPrefs
         Dim iTempGuides As Integer
         Dim conv As New Informatix.MGDS.Conversation
         Dim iColourIndex As Integer
-        Dim iWidth, iAlpha, r, g, b As New Integer
+        Dim iWidth, iAlpha, r, g, b As Integer
 
         ' The log is opened before Try so the Catch can write the API function name and message to
         ' it.

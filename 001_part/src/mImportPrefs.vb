@@ -40,7 +40,7 @@ Module mImportPrefs
                           "Version mismatch." & vbCrLf & _
                           "Saved file is for " & Mid$(sPreProductVersion, 2, Len(sPreProductVersion) - 2) & vbCrLf & _
                           "Current session is " & sActiveProduct & vbCrLf & _
-                          "Do you wish to import the settings into " & sActiveProduct & " ?", CType(MsgBoxStyle.Exclamation + MsgBoxStyle.YesNo, MsgBoxStyle)) = MsgBoxResult.No Then
+                          "Do you wish to import the settings into " & sActiveProduct & " ?", MsgBoxStyle.Exclamation + MsgBoxStyle.YesNo) = MsgBoxResult.No Then
                     FileClose(1)
                     oToWriter = File.AppendText(logFile)
                     oToWriter.WriteLine("Version mismatch. Import stopped")
@@ -186,12 +186,12 @@ Module mImportPrefs
 
     Sub ReadGeneral()
         Dim sDum As String
-        Dim hp_rsl As Integer
-        Dim hp_snap As Integer
-        Dim hp_when As Integer
-        Dim gArcMin As Integer
-        Dim gMax As Integer
-        Dim gShapes As Integer
+        Dim iWidth As Integer
+        Dim iColourIndex As Integer
+        Dim r As Integer
+        Dim g As Integer
+        Dim b As Integer
+        Dim iAlpha As Integer
 
         Dim oToWriter As StreamWriter = File.AppendText(logFile)
         Dim convPref As New Conversation
@@ -254,16 +254,16 @@ Module mImportPrefs
                         While InStr(sDum, "Guides") <> 0
                             Input(1, sCodeString)
                             Dim index As Integer
-                            Dim comma(1) As Integer
+                            Dim slash(1) As Integer
                             ' Each guide is "x/y/z", e.g. "1.5/2/0" gives x=1.5, y=2, z=0. With
                             ' fewer than two slashes a Mid$ length goes negative and throws. The
                             ' Catch below logs it, and none of the General settings are then
                             ' applied.
-                            comma(0) = InStr(sCodeString, "/")
-                            comma(1) = InStr((comma(0) + 1), sCodeString, "/")
-                            PrefGuides(index).x = CDbl(Mid$(sCodeString, 1, comma(0) - 1))
-                            PrefGuides(index).y = CDbl(Mid$(sCodeString, comma(0) + 1, comma(1) - (comma(0) + 1)))
-                            PrefGuides(index).z = CDbl(Mid$(sCodeString, comma(1) + 1))
+                            slash(0) = InStr(sCodeString, "/")
+                            slash(1) = InStr(slash(0) + 1, sCodeString, "/")
+                            PrefGuides(index).x = CDbl(Mid$(sCodeString, 1, slash(0) - 1))
+                            PrefGuides(index).y = CDbl(Mid$(sCodeString, slash(0) + 1, slash(1) - (slash(0) + 1)))
+                            PrefGuides(index).z = CDbl(Mid$(sCodeString, slash(1) + 1))
                             index += 1
                             numPrefGuides = index
                             ' Grows the array one past the guides read so the next pass has a slot
@@ -271,23 +271,23 @@ Module mImportPrefs
                             ' first guide is written, and afterwards it holds one spare element
                             ' beyond numPrefGuides.
                             ReDim Preserve PrefGuides(numPrefGuides)
-                            comma(0) = 0
-                            comma(1) = 0
+                            slash(0) = 0
+                            slash(1) = 0
                             Input(1, sDum)
                         End While
                         Input(1, gPattern)
                         Input(1, sDum)
-                        Input(1, hp_rsl)
+                        Input(1, iWidth)
                         Input(1, sDum)
-                        Input(1, hp_snap)
+                        Input(1, iColourIndex)
                         Input(1, sDum)
-                        Input(1, hp_when)
+                        Input(1, r)
                         Input(1, sDum)
-                        Input(1, gArcMin)
+                        Input(1, g)
                         Input(1, sDum)
-                        Input(1, gMax)
+                        Input(1, b)
                         Input(1, sDum)
-                        Input(1, gShapes)
+                        Input(1, iAlpha)
                         Input(1, sDum)
                         Input(1, PrefSnapCycle)
                     End If
@@ -319,7 +319,7 @@ Module mImportPrefs
                 If numPrefGuides > 0 Then
                     Cad.PrefGuides(numPrefGuides, PrefGuides)
                 End If
-                Cad.PrefGuideStyle(gPattern, hp_rsl, hp_snap, hp_when, gArcMin, gMax, gShapes)
+                Cad.PrefGuideStyle(gPattern, iWidth, iColourIndex, r, g, b, iAlpha)
                 Cad.PrefSnapCycle(PrefSnapCycle)
             End If
             Cad.Echo("General Preferences loaded")
@@ -631,7 +631,7 @@ Module mImportPrefs
             Dim c2 As Integer
             Dim c3 As Integer
             Dim col As Integer
-            Dim r As Integer
+            Dim p As Integer
             FileOpen(1, PrefsFile, OpenMode.Input)
             Do Until EOF(1)
                 sCodeString = LineInput(1)
@@ -641,13 +641,13 @@ Module mImportPrefs
                     ' order read. Then come the background and selection colours as integers.
                     ' Colours are applied as they are read, so a short section leaves the earlier
                     ' entries already changed.
-                    For r = 1 To 256
+                    For p = 1 To 256
                         Input(1, sDum)
                         Input(1, c3)
                         Input(1, c2)
                         Input(1, c1)
-                        Cad.PrefColour(r, c3, c2, c1)
-                    Next r
+                        Cad.PrefColour(p, c3, c2, c1)
+                    Next p
                     Input(1, sDum)
                     Input(1, col)
                     Input(1, sDum)
@@ -684,22 +684,22 @@ Module mImportPrefs
         Dim convPref As New Conversation
 
         Try
-            Dim nDum As Integer
+            Dim p As Integer
             FileOpen(1, PrefsFile, OpenMode.Input)
             Do Until EOF(1)
                 sCodeString = LineInput(1)
                 If sCodeString = "[Colours]" Then
                     convPref.Start()
-                    For nDum = 1 To 256
+                    For p = 1 To 256
                         Input(1, sDum)
                         ' Same 256 entries with a fourth value, kept in the shared Red, Green,
                         ' Blue and Alpha arrays at 1-based indexes.
-                        Input(1, Red(nDum))
-                        Input(1, Green(nDum))
-                        Input(1, Blue(nDum))
-                        Input(1, Alpha(nDum))
-                        Cad.PrefColourEx(nDum, Red(nDum), Green(nDum), Blue(nDum), Alpha(nDum))
-                    Next nDum
+                        Input(1, Red(p))
+                        Input(1, Green(p))
+                        Input(1, Blue(p))
+                        Input(1, Alpha(p))
+                        Cad.PrefColourEx(p, Red(p), Green(p), Blue(p), Alpha(p))
+                    Next p
 
                     ' Background and selection are read as text and passed to Cad.Pref as
                     ' name=value strings, not converted to integers.
@@ -1074,21 +1074,22 @@ Module mImportPrefs
                         Input(1, ViewButton(2))
                         Input(1, ViewButton(3))
                         Input(1, ViewButton(4))
-                        ' Same scheme with four flags as bits 1, 2, 4 and 8, e.g. flags 1,0,1,0
-                        ' give 5. The control is cleared to 0 before the combined value is set.
+                        ' The four flags are the ButtonVis bits in the order the export writes them,
+                        ' e.g. flags 1,0,1,0 give Blanked and BlankInconstruction. The control is
+                        ' cleared to 0 before the combined value is set.
                         newStatus = 0
-                        Cad.PrefViewControl(index, CType(0, ButtonVis))
+                        Cad.PrefViewControl(index, 0)
                         If ViewButton(1) = 1 Then
-                            newStatus = 1
+                            newStatus = ButtonVis.Blanked
                         End If
                         If ViewButton(2) = 1 Then
-                            newStatus += 2
+                            newStatus += ButtonVis.IsometricConstruction
                         End If
                         If ViewButton(3) = 1 Then
-                            newStatus += 4
+                            newStatus += ButtonVis.BlankInconstruction
                         End If
                         If ViewButton(4) = 1 Then
-                            newStatus += 8
+                            newStatus += ButtonVis.ShadeInConstruction
                         End If
                         Cad.PrefViewControl(index, newStatus)
                     Next index
@@ -1117,7 +1118,7 @@ Module mImportPrefs
     Sub ReadWindowStatus()
         Dim sDum As String
         Dim sCodeString As String
-        Dim nDum As Integer
+        Dim w As Integer
         Dim dw As OptWindow
         Dim winSta(7) As Integer
         Dim oToWriter As StreamWriter = File.AppendText(logFile)
@@ -1130,34 +1131,33 @@ Module mImportPrefs
             Do Until EOF(1)
                 sCodeString = LineInput(1)
                 If sCodeString = "[Window Status]" Then
-                    For nDum = 1 To 7
+                    For w = 1 To 7
                         Input(1, sDum)
-                        Input(1, winSta(nDum))
-                    Next nDum
-                    ' Flags 1 to 3 map to bits 1, 2 and 4, and flags 4 to 7 to bits 32, 64, 128
-                    ' and 256; 8 and 16 are never set. All seven on gives 487. Only a stored value
-                    ' of exactly 1 counts as on.
+                        Input(1, winSta(w))
+                    Next w
+                    ' Flags 1 to 7 are the OptWindow bits in the order the export writes them, from
+                    ' Query to MiniWindowEditor. Only a stored value of exactly 1 counts as on.
                     dw = 0
                     If winSta(1) = 1 Then
-                        dw = 1
+                        dw = OptWindow.Query
                     End If
                     If winSta(2) = 1 Then
-                        dw += 2
+                        dw += OptWindow.Dialogue
                     End If
                     If winSta(3) = 1 Then
-                        dw += 4
+                        dw += OptWindow.Toolbars
                     End If
                     If winSta(4) = 1 Then
-                        dw += 32
+                        dw += OptWindow.ViewParameters
                     End If
                     If winSta(5) = 1 Then
-                        dw += 64
+                        dw += OptWindow.StandardsNavigator
                     End If
                     If winSta(6) = 1 Then
-                        dw += 128
+                        dw += OptWindow.StandardsOrganiser
                     End If
                     If winSta(7) = 1 Then
-                        dw += 256
+                        dw += OptWindow.MiniWindowEditor
                     End If
                     Exit Do
                 End If
