@@ -31,7 +31,6 @@ Function add_layer(ByRef layer_name As String, ByRef layer_number As Integer, By
 	Dim filename As String
 	Dim v As Integer
 	Dim f As Integer
-	Dim c As Integer
 	
 	filename = ""
 	For i = 1 To Len(layer_name)
@@ -352,13 +351,9 @@ Dim window_entry As String
 	Dim window_path As String
 	Dim RestOfLine As String
 	Dim InLinePos As Integer
-	Dim phase_name As String
-	Dim layer_number As Integer
-	Dim phase_link As Integer
 	Dim phase_pen As Integer
 	Dim phase_hue As Integer
 	Dim phase_status As PhStat
-	Dim phase_vis As Integer
     Dim phase_link_name As String
 	Dim phase_lname As String
 	Dim phase_cname As String
@@ -505,8 +500,6 @@ End Sub
 	
 Sub select_export_entities()
     Dim l_index As Integer
-    Dim l_number As Integer
-    Dim l_name As String
     Dim layer_link As Integer
     Dim rvalue As String
     Dim windowIndex As Integer
