@@ -66,9 +66,9 @@ End Function
 	
 Sub BuildWndListWorker(ByRef Window_Alias As String)
 
-	Dim filename() As String
+	Dim subfolders() As String
 	Dim i As Integer
-	Dim Maxwndcount As Integer
+	Dim subfolderCount As Integer
 	Dim single_filename As String
 	Dim wndfilespec As String 'filename with range character to obtain
 	'             window filename data
@@ -96,7 +96,7 @@ Sub BuildWndListWorker(ByRef Window_Alias As String)
 		
 	Loop 
 	If expandable <> 0 Then
-		Maxwndcount = 0
+		subfolderCount = 0
 		' Dir keeps one shared enumeration, so a recursive call would restart it; subfolder names
 		' are gathered first and visited only after this listing ends.
 		wndfilespec = Window_Alias & "*.*"
@@ -106,17 +106,17 @@ Sub BuildWndListWorker(ByRef Window_Alias As String)
 		Do Until single_filename = ""
 			If (single_filename <> ".") And (single_filename <> "..") Then
 				If (GetAttr(Window_Alias & single_filename) And FileAttribute.Directory) = FileAttribute.Directory Then
-					Maxwndcount = Maxwndcount + 1
-					ReDim Preserve filename(Maxwndcount)
-					filename(Maxwndcount - 1) = single_filename
+					subfolderCount = subfolderCount + 1
+					ReDim Preserve subfolders(subfolderCount)
+					subfolders(subfolderCount - 1) = single_filename
 				End If
 			End If
 			single_filename = Dir
 		Loop 
-		For i = 0 To Maxwndcount - 1
-            Dim filename_s As String
-			filename_s = Window_Alias & filename(i) & "\"
-			BuildWndListWorker(filename_s)
+		For i = 0 To subfolderCount - 1
+            Dim subfolderPath As String
+			subfolderPath = Window_Alias & subfolders(i) & "\"
+			BuildWndListWorker(subfolderPath)
 			' The recursive call changed into the subfolder, so step back before the next sibling.
 			ChDir("..")
 		Next i
